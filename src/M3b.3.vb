@@ -91,10 +91,10 @@ Partial Module M3b
         Public Shared Function HeatDesc(ByVal s As Integer,
                                         ByVal h As Integer,
                                         ByVal totNumHeats As Integer,
-                                        ByVal foreward As Boolean,
-                                        ByVal standaloneSession As Boolean,
-                                        ByVal standaloneDblFin As Boolean,
-                                        ByVal useDeterminer As Boolean) As String
+                                        Optional ByVal foreward As Boolean = True,
+                                        Optional ByVal standaloneSession As Boolean = False,
+                                        Optional ByVal standaloneDblFin As Boolean = False,
+                                        Optional ByVal useDeterminer As Boolean = False) As String
 
             Dim sFCS As String = Nothing
             Dim temp As String

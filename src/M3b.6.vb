@@ -296,7 +296,6 @@ Partial Public Module M3b
          ' is never set.
          started = New Boolean(NumHeats(Fs)) {}
          If Not Comp.TotalsOnly Then
-            With Comp
                For FsH = 1 To NumHeats(Fs)
                   For FsR = 1 To NumRaces(Fs, FsH)
                      For FsL = 1 To NumLines(Fs, FsH)
@@ -307,7 +306,6 @@ Partial Public Module M3b
                      Next
                   Next
                Next
-            End With
          ElseIf Comp.TotalsOnly Then
             If tpAutoTest Then MsgBox("Not Here!")
             For FsH = 1 To Comp.OssNumHeats(Fs)
@@ -331,7 +329,6 @@ Partial Public Module M3b
             Fs = Comp.TotNumSessions - Comp.NumTrials + 2
             started = New Boolean(Comp.OssNumHeats(Fs)) {}
             If Not Comp.TotalsOnly Then
-               With Comp
                   For FsH = 1 To NumHeats(Fs)
                      For FsR = 1 To NumRaces(Fs, FsH)
                         For FsL = 1 To NumLines(Fs, FsH)
@@ -340,7 +337,6 @@ Partial Public Module M3b
                         Next
                      Next
                   Next
-               End With
             ElseIf Comp.TotalsOnly Then
                If tpAutoTest Then MsgBox("Not Here!")
                For FsH = 1 To Comp.OssNumHeats(Fs)

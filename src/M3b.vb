@@ -16,7 +16,14 @@ Partial Public Module M3b
         ' UnitName stores the team name.
         Private Shared _unitName As Dictionary(Of String, String)
         ' Displayed above the unit level compitition result table.
-        Public Shared WriteOnly Property UnitName(ByVal u As String) As String
+        Public Shared Property UnitName(ByVal u As String) As String
+            Get
+                If tpAutoTest AndAlso IsNumeric(u) Then MsgBox("UnitName: UnitID is NOT prefixed with a 'u'")
+                If u = Nothing Or u = "" Then Return ""
+                Dim k As String = u
+                If _unitName.ContainsKey(k) Then Return _unitName(k)
+                Return ""
+            End Get
             Set(value As String)
                 ' Unit IDs are expected to carry a 'u' prefix. This check runs only when
                 ' tpAutoTest is set, and it only shows a message. The value is still stored under

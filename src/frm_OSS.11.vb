@@ -692,6 +692,7 @@ Partial Public Class frm_OSS
                 btn_Heat(Session, Heat).Location = New Point(IniColumnLeftHeat, _
                                                                 IniRowTop)
                 AddHandler btn_Heat(Session, Heat).Click, AddressOf Handler_btn_Heat_Click
+                AddHandler btn_Heat(Session, Heat).MouseUp, Sub(s, e) If e.Button = MouseButtons.Right Then Handler_btn_Heat_RightClick(s, e)
 
                 pnl_FormDataButtons.Controls.Add(btn_Heat(Session, Heat))
             Next

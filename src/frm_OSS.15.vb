@@ -327,6 +327,7 @@ Partial Public Class frm_OSS
         pnl_TB(xPanel).AutoScroll = True
         AddHandler pnl_TB(xPanel).Click, AddressOf Handler_pnl_TB_Click
         AddHandler pnl_TB(xPanel).Scroll, AddressOf Handler_pnl_TB_Scroll
+        AddHandler pnl_TB(xPanel).Paint, AddressOf Handler_pnl_TB_Paint
         pnl_FormData.Controls.Add(pnl_TB(xPanel))
         Call RePositionTBPanel(xPanel)
         pnl_TB(xPanel).Visible = False

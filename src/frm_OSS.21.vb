@@ -140,15 +140,15 @@ Partial Public Class frm_OSS
 
 #Region "Define fonts"
 
-        fonttext1head = New XFont(spPaperFontName, FontSizeHead1, XFontStyle.BoldItalic)
-        fonttext2head = New XFont(spPaperFontName, FontSizeHead2, XFontStyle.BoldItalic)
-        fonttext3head = New XFont(spPaperFontName, FontSizeHead3, XFontStyle.BoldItalic)
-        fonttext4head = New XFont(spPaperFontName, FontSizeHead4, XFontStyle.BoldItalic)
+        fonttext1head = New XFont(spPaperFontName, FontSizeHead1, XFontStyleEx.BoldItalic)
+        fonttext2head = New XFont(spPaperFontName, FontSizeHead2, XFontStyleEx.BoldItalic)
+        fonttext3head = New XFont(spPaperFontName, FontSizeHead3, XFontStyleEx.BoldItalic)
+        fonttext4head = New XFont(spPaperFontName, FontSizeHead4, XFontStyleEx.BoldItalic)
 
-        fonttextY = New XFont(spPaperFontName, FontSizeText1, XFontStyle.BoldItalic)
-        fonttextstd = New XFont(spPaperFontName, FontSizeText2, XFontStyle.BoldItalic)
+        fonttextY = New XFont(spPaperFontName, FontSizeText1, XFontStyleEx.BoldItalic)
+        fonttextstd = New XFont(spPaperFontName, FontSizeText2, XFontStyleEx.BoldItalic)
 
-        fonttextX = New XFont(spPaperFontName, FontSizeTiming, XFontStyle.BoldItalic)
+        fonttextX = New XFont(spPaperFontName, FontSizeTiming, XFontStyleEx.BoldItalic)
 
 #End Region
 
@@ -163,7 +163,7 @@ Partial Public Class frm_OSS
         Dim penforline = New XPen(XColors.Transparent)
         penforline.Width = 0
 
-        fonttextstd42 = New XFont(spPaperFontName, spPaperFontSizeDocType, XFontStyle.BoldItalic)
+        fonttextstd42 = New XFont(spPaperFontName, spPaperFontSizeDocType, XFontStyleEx.BoldItalic)
 
         Dim spCB = New XPen(XColor.FromArgb(0, 0, 0))    'box around flag image
         pen2.Width = 1
@@ -194,11 +194,11 @@ Partial Public Class frm_OSS
         For index = 1 To 12
 
             If index <= 3 Then
-                myFonts(index) = New XFont(spPaperFontName, 48, XFontStyle.BoldItalic)
+                myFonts(index) = New XFont(spPaperFontName, 48, XFontStyleEx.BoldItalic)
             ElseIf index > 3 And index <= 8 Then
-                myFonts(index) = New XFont(spPaperFontName, index * 16, XFontStyle.BoldItalic)
+                myFonts(index) = New XFont(spPaperFontName, index * 16, XFontStyleEx.BoldItalic)
             ElseIf index > 8 Then
-                myFonts(index) = New XFont(spPaperFontName, 128, XFontStyle.BoldItalic)
+                myFonts(index) = New XFont(spPaperFontName, 128, XFontStyleEx.BoldItalic)
             End If
 
         Next index
@@ -877,7 +877,7 @@ Partial Public Class frm_OSS
         ' The folder is created if missing and the file name comes from Head, so printing the same
         ' report again writes to the same path. Any error is only shown to the user.
         Try
-            IO.Directory.CreateDirectory(spFullPrintFolderName)
+            System.IO.Directory.CreateDirectory(spFullPrintFolderName)
             spFullPrintName = spFullPrintFolderName & Head & ".pdf"
             Doc.Save(spFullPrintName)
             DumpLogosToFile(Head)

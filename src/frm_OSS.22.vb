@@ -213,11 +213,11 @@ Partial Public Class frm_OSS
         Else
           MsgBox("Invalid number of lines!")
         End If
-        HeaderFont = New XFont(spPaperFontName, HeaderFont_Size, XFontStyle.BoldItalic)
-        FooterFont = New XFont(spPaperFontName, FooterFont_Size, XFontStyle.BoldItalic)
-        NormalFont = New XFont(spPaperFontName, NormalFont_Size, XFontStyle.BoldItalic)
-        ItalicFont = New XFont(spPaperFontName, ItalicFont_Size, XFontStyle.BoldItalic)
-        TinyFont = New XFont(spPaperFontName, TinyFont_Size, XFontStyle.BoldItalic)
+        HeaderFont = New XFont(spPaperFontName, HeaderFont_Size, XFontStyleEx.BoldItalic)
+        FooterFont = New XFont(spPaperFontName, FooterFont_Size, XFontStyleEx.BoldItalic)
+        NormalFont = New XFont(spPaperFontName, NormalFont_Size, XFontStyleEx.BoldItalic)
+        ItalicFont = New XFont(spPaperFontName, ItalicFont_Size, XFontStyleEx.BoldItalic)
+        TinyFont = New XFont(spPaperFontName, TinyFont_Size, XFontStyleEx.BoldItalic)
         'print the heat title
         CurrentX = NegX
         CurrentY = TopY
@@ -285,7 +285,7 @@ Partial Public Class frm_OSS
         'mark the lower final with DO NOT USE
         If Comp.isFinal(Group) And Comp.LowerFinals And Heat = Comp.B_FinalNum Then
           FontSize = 72
-          BigFont = New XFont(spPaperFontName, FontSize, XFontStyle.Bold)
+          BigFont = New XFont(spPaperFontName, FontSize, XFontStyleEx.Bold)
           rototation = -10
           pt = New XPoint(200, 400)
           ' A separate graphics object is used so the rotation affects only the stamp, not the

@@ -39,7 +39,7 @@ Partial Public Class frm_OSS
                 MsgBox("Invalid input value for PrintPoints: " & FieldType)
         End Select
         PointsText = ValPrtTxt(PointsValue)
-        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyle.Bold)
+        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyleEx.Bold)
         PointsFormat = XStringFormats.Center
 
         gfx.DrawString(PointsText, PointsFont, PointsColour, Xasbs, Yasbs, PointsFormat)
@@ -76,7 +76,7 @@ Partial Public Class frm_OSS
                 MsgBox("Invalid input value for PrintPoints: " & FieldType)
         End Select
         PointsText = ValPrtTxt(PointsValue)
-        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyle.Bold)
+        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyleEx.Bold)
         PointsFormat = XStringFormats.Center
 
         gfx.DrawString(PointsText, PointsFont, PointsColour, Xasbs, Yasbs, PointsFormat)
@@ -123,7 +123,7 @@ Partial Public Class frm_OSS
                 MsgBox("Invalid input value for PrintPoints: " & FieldType)
         End Select
         PointsText = ValPrtTxt(PointsValue)
-        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyle.Bold)
+        PointsFont = New XFont(spPaperFontName, PointsSize, XFontStyleEx.Bold)
         PointsFormat = XStringFormats.Center
 
         gfx.DrawString(PointsText, PointsFont, PointsColour, Xasbs, Yasbs, PointsFormat)
@@ -251,10 +251,10 @@ Partial Public Class frm_OSS
 
         pdfDocument = New PdfDocument
 
-        xlprintFontA = New XFont(spPaperFontName, 14, XFontStyle.Bold)
-        xlprintFontB = New XFont(spPaperFontName, 12, XFontStyle.Bold)
-        xlprintFontC = New XFont(spPaperFontName, 12, XFontStyle.Regular)
-        xlprintFontD = New XFont(spPaperFontName, 10, XFontStyle.Regular)
+        xlprintFontA = New XFont(spPaperFontName, 14, XFontStyleEx.Bold)
+        xlprintFontB = New XFont(spPaperFontName, 12, XFontStyleEx.Bold)
+        xlprintFontC = New XFont(spPaperFontName, 12, XFontStyleEx.Regular)
+        xlprintFontD = New XFont(spPaperFontName, 10, XFontStyleEx.Regular)
         Dim tmpLineHeight As Integer = 4
         newPageRider = True
         Dim GridLineHeight As Integer, w As Integer

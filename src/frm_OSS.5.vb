@@ -359,14 +359,13 @@ Partial Public Class frm_OSS
 
         'Change color to closed or open heat and make all boxes
         'Read Only or not
-        With Comp
             ' Only these three states are handled. For any other value the boxes keep colours and
             ' lock state from the previously shown heat.
-            Select Case .OSSHS(S, H)
+            Select Case Comp.OSSHS(S, H)
                 Case HeatStatus.Closed, HeatStatus.ClosedSorted
                     chbox_UsePP.Visible = True
                     chbox_UsePP.Enabled = False
-                    chbox_UsePP.Checked = .OSSUsePP(S, H)
+                    chbox_UsePP.Checked = Comp.OSSUsePP(S, H)
                     pnl_FormDataInfo.BackColor = ColorPanelClosed
                     lbl_HS.ForeColor = Red
                     lbl_HS.Text = txtF05T313 'Heat is closed
@@ -628,7 +627,6 @@ Partial Public Class frm_OSS
                     btn_SortHeat.Visible = True
                     btn_SortHeat.Enabled = False
             End Select
-        End With
 
         V = 10
         S1 = 1

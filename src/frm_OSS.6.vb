@@ -148,8 +148,8 @@ Partial Public Class frm_OSS
 				' Fixed columns: name padded to 70, X padded to 10, Y starting at column 81; Left
 				' truncates names longer than 70.
 				sP0 = ("tbox_PP(" & i & ")").PadRight(70, " "c)
-				sP0 = Left(sP0, 70) & CStr(X(i)).PadRight(10, " ")
-				sP0 = Left(sP0, 80) & CStr(Y(i))
+				sP0 = Strings.Left(sP0, 70) & CStr(X(i)).PadRight(10, " ")
+				sP0 = Strings.Left(sP0, 80) & CStr(Y(i))
 				outfile.WriteLine(sP0)
 			Next
 
@@ -163,8 +163,8 @@ Partial Public Class frm_OSS
 				X(i) = cbox_TBeF(i).PointToScreen(pt).X
 				Y(i) = cbox_TBeF(i).PointToScreen(pt).Y
 				sP0 = ("cbox_TBeF(" & i & ")").PadRight(70, " "c)
-				sP0 = Left(sP0, 70) & CStr(X(i)).PadRight(10, " ")
-				sP0 = Left(sP0, 80) & CStr(Y(i))
+				sP0 = Strings.Left(sP0, 70) & CStr(X(i)).PadRight(10, " ")
+				sP0 = Strings.Left(sP0, 80) & CStr(Y(i))
 				outfile.WriteLine(sP0)
 			Next
 
@@ -211,8 +211,8 @@ Partial Public Class frm_OSS
 							Y(iA) = cbox_TB_Pos(1, iG, iA).PointToScreen(pt).Y
 
 							sP0 = ("cbox_TB_Pos(" & iG & "," & iA & ")").PadRight(70, " "c)
-							sP0 = Left(sP0, 70) & CStr(X(iA)).PadRight(10, " ")
-							sP0 = Left(sP0, 80) & CStr(Y(iA))
+							sP0 = Strings.Left(sP0, 70) & CStr(X(iA)).PadRight(10, " ")
+							sP0 = Strings.Left(sP0, 80) & CStr(Y(iA))
 							outfile.WriteLine(sP0)
 						End If
 					Next
@@ -225,8 +225,8 @@ Partial Public Class frm_OSS
 						' The label carries no tie-break index, so entries for TB 1 and TB 2 share
 						' names; only the displayed tie-break is written.
 						sP0 = ("btn_TieBreakOK(" & iG & ")").PadRight(70, " "c)
-						sP0 = Left(sP0, 70) & CStr(xCur).PadRight(10, " ")
-						sP0 = Left(sP0, 80) & CStr(yCur)
+						sP0 = Strings.Left(sP0, 70) & CStr(xCur).PadRight(10, " ")
+						sP0 = Strings.Left(sP0, 80) & CStr(yCur)
 						outfile.WriteLine(sP0)
 					End If
 				Next iG
@@ -252,8 +252,8 @@ Partial Public Class frm_OSS
 							Y(iA) = cbox_TB_Pos(2, iG, iA).PointToScreen(pt).Y
 
 							sP0 = ("cbox_TB_Pos(" & iG & "," & iA & ")").PadRight(70, " "c)
-							sP0 = Left(sP0, 70) & CStr(X(iA)).PadRight(10, " ")
-							sP0 = Left(sP0, 80) & CStr(Y(iA))
+							sP0 = Strings.Left(sP0, 70) & CStr(X(iA)).PadRight(10, " ")
+							sP0 = Strings.Left(sP0, 80) & CStr(Y(iA))
 							outfile.WriteLine(sP0)
 						End If
 					Next
@@ -265,8 +265,8 @@ Partial Public Class frm_OSS
 						yCur = btn_TieBreakOK2(2, iG).PointToScreen(pt).Y
 
 						sP0 = ("btn_TieBreakOK(" & iG & ")").PadRight(70, " "c)
-						sP0 = Left(sP0, 70) & CStr(xCur).PadRight(10, " ")
-						sP0 = Left(sP0, 80) & CStr(yCur)
+						sP0 = Strings.Left(sP0, 70) & CStr(xCur).PadRight(10, " ")
+						sP0 = Strings.Left(sP0, 80) & CStr(yCur)
 						outfile.WriteLine(sP0)
 
 					End If

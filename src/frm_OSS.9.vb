@@ -8,20 +8,16 @@ Imports ZalvaRel.M5
 Partial Public Class frm_OSS
     Inherits System.Windows.Forms.Form
 
-    Friend WithEvents chbox_UsePP As System.Windows.Forms.CheckBox
-    Friend WithEvents chbox_OSSTestMode As System.Windows.Forms.CheckBox
 
     '----------------
     ' Module Globals
     '----------------
 
-    Private CurrentlyDisplayedSession, CurrentlyDisplayedHeat As Integer
 
     '-------------------------
     ' Score Sheet HEADER EVENTS
     '-------------------------
 
-    Private chbox_OSSTestMode_ExecuteCode As Boolean
     Private Sub chbox_OSSTestMode_MouseDown(sender As Object, e As System.EventArgs) Handles chbox_OSSTestMode.MouseDown
         ' Set only by a mouse click, so the CheckedChanged handlers act on user clicks and return
         ' at once when code changes Checked.
@@ -91,7 +87,7 @@ Partial Public Class frm_OSS
 
         If chbox_UsePP.Checked Then
             'show PP column
-            Comp.set_OssUsePP(sx, hx, True)
+            Comp.OssUsePP(sx, hx) = True
             ' The instruction box is shown only when tp_OSSTestMode is False.
             If tp_OSSTestMode = False Then
                 ' there is no need for an instruction if testing mode active
@@ -106,18 +102,18 @@ Partial Public Class frm_OSS
             'hide PP column
 
             ' clear zero values in PP column
-            For i = 1 To Comp.get_OssNumLines(sx, hx)
+            For i = 1 To Comp.OssNumLines(sx, hx)
                 ' A "0" counts as no entry. Zeros are cleared before the check below, so a column
                 ' holding only zeros can still be hidden. They are cleared even when hiding is
                 ' refused.
-                If Comp.get_OssPP(sx, hx, i) = "0" Then
-                    Comp.set_OssPP(sx, hx, i, "")
+                If Comp.OssPP(sx, hx, i) = "0" Then
+                    Comp.OssPP(sx, hx, i) = ""
                 End If
             Next i
 
             ' check if data exists in PP column
-            For i = 1 To Comp.get_OssNumLines(sx, hx)
-                If Comp.get_OssPP(sx, hx, i) <> "" Then
+            For i = 1 To Comp.OssNumLines(sx, hx)
+                If Comp.OssPP(sx, hx, i) <> "" Then
                     PenlatyPoints_DataExists = True
                 End If
             Next i
@@ -142,7 +138,7 @@ Partial Public Class frm_OSS
                 Exit Sub
             Else
                 ' no data in PP column exists --> remove PP column and hide checkbox as expected
-                Comp.set_OssUsePP(sx, hx, False)
+                Comp.OssUsePP(sx, hx) = False
 
                 'update current heat in spreadsheet file
                 AutoUploadCurrentHeat(sx, hx)
@@ -185,7 +181,7 @@ Partial Public Class frm_OSS
         ' The form is marked saved only after WriteCompFile returns. If the write throws, the flag
         ' stays unchanged.
         M3.WriteCompFile(sp_CompFileName)
-        Comp.set_FormIsSaved(FormIndex:=5, FormSaveStatus:=True)
+        Comp.FormIsSaved(5) = True
     End Sub
 
     Private Sub btn_ScoreSheetCorrections_Click(sender As Object, e As EventArgs) Handles btn_ScoreSheetCorrections.Click

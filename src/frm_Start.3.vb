@@ -1,6 +1,5 @@
 Imports System.IO
 Imports Excel = Microsoft.Office.Interop.Excel
-Imports PDFsharp = PdfSharp
 Imports EPPlus = OfficeOpenXml
 
 Partial Public Class frm_Start

@@ -44,7 +44,6 @@ Partial Public Class frm_Start
             F0.M6.Enabled = True
         End If
 
-        With Comp
             ' Any other Type leaves M3's current text unchanged.
             Select Case Comp.Type
                 Case "Ind"
@@ -54,7 +53,6 @@ Partial Public Class frm_Start
                 Case "Team"
                     F0.M3.Text = "Teams"
             End Select
-        End With
 
         With F0
             .tsmi_M1.BackColor = spMenuStripBackColor
