@@ -5,7 +5,7 @@ Public Class frm_Comp
     Inherits Form
 
     Public Sub New()
-        Text = "Competition"
+        Text = sp_CompDisplayName
     End Sub
 
 End Class

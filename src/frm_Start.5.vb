@@ -12,6 +12,7 @@ Partial Public Class frm_Start
         AddHandler ImportCompetitionToolStripMenuItem.Click, AddressOf ImportCompetitionToolStripMenuItem_Click
         AddHandler btn_ExitGamesPro.Click, AddressOf Button1_Click
         AddHandler TestToolStripMenuItem1.Click, AddressOf TestToolStripMenuItem1_Click
+        AddHandler FileMaintToolStripMenuItem.Click, AddressOf DeleteCompetitionsToolStripMenuItem_Click
     End Sub
 
     ''' <summary>
@@ -38,6 +39,8 @@ Partial Public Class frm_Start
         Create_LUC_MenuItems2("")
         VerifyCompFileNames()
         UpdateMainMenuItems9()
+        ' The official race lists come first; their worker then starts the newest-release check.
+        bgw_DownloadUpdateOfficialRaces.RunWorkerAsync()
     End Sub
 
     Friend Sub JoinLUCMenuItem(ByVal item As ToolStripItem)

@@ -310,8 +310,8 @@ Partial Public Class frm_Start
             '#####################################################################################
 
             'DOWNLOAD ANY NEW RACES
-            Dim sp_ImportPathFileNameTeamRaces As String = "D:\MyData\Documents\Visual Studio 2008\Projects\GamesPro45\GamesPro45\bin\Debug\Data\Prod\Races\Races_Team_Int.dat"
-            Dim sp_ImportPathFileNameTeamEquip As String = "D:\MyData\Documents\Visual Studio 2008\Projects\GamesPro45\GamesPro45\bin\Debug\Data\Prod\Equipment\Equ_Team_Int.dat"
+            Dim sp_ImportPathFileNameTeamRaces As String = spRaceListFolder & "Races_Team_Int.dat"
+            Dim sp_ImportPathFileNameTeamEquip As String = IO.Path.Combine(spDataFolder, "Equipment", "Equ_Team_Int.dat")
             ' Splits on CR and LF as separate characters and drops empty entries, so both CRLF and
             ' LF text give one entry per line. For example, "A" & vbCrLf & "B" & vbCrLf gives
             ' {"A", "B"}.

@@ -46,7 +46,14 @@ Public Module UI
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                                    If f.Modal AndAlso f.Visible AndAlso handled.Add(f) Then
                                        seen.Add(f.Text & ": " & TextOf(f))
-                                       If handler Is Nothing OrElse Not handler(f) Then f.DialogResult = answer
+                                       ' On a timer of its own, so that this one still ticks in a dialog the handler opens.
+                                       Dim d As Form = f
+                                       Dim once As New Timer With {.Interval = 1}
+                                       AddHandler once.Tick, Sub()
+                                                                 once.Dispose()
+                                                                 If handler Is Nothing OrElse Not handler(d) Then d.DialogResult = answer
+                                                             End Sub
+                                       once.Start()
                                    End If
                                Next
                            End Sub
