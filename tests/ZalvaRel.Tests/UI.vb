@@ -51,7 +51,7 @@ Public Module UI
                                        Dim once As New Timer With {.Interval = 1}
                                        AddHandler once.Tick, Sub()
                                                                  once.Dispose()
-                                                                 If handler Is Nothing OrElse Not handler(d) Then d.DialogResult = answer
+                                                                 If handler Is Nothing OrElse Not handler(d) Then Press(d, answer)
                                                              End Sub
                                        once.Start()
                                    End If
@@ -67,6 +67,12 @@ Public Module UI
         End Try
         Return seen
     End Function
+
+    ''' <summary>Clicks the dialog's button for answer ("OK", "Yes", ...), or sets its result where it has none.</summary>
+    Public Sub Press(d As Form, answer As DialogResult)
+        Dim b As Button = AllControls(d).OfType(Of Button).FirstOrDefault(Function(x) x.DialogResult = answer OrElse x.Text.Replace("&", "") = answer.ToString())
+        If b IsNot Nothing Then b.PerformClick() Else d.DialogResult = answer
+    End Sub
 
     ''' <summary>The text a dialog shows: Mono's message box keeps it in a field, other forms in their controls.</summary>
     Public Function TextOf(f As Form) As String
