@@ -41,11 +41,22 @@ Partial Public Class frm_Start
     ''' </summary>
     Private Sub OpenDocument(ByVal fileName As String)
         Try
-            Process.Start(spDocFolder & fileName)
+            StartDocument(spDocFolder & fileName)
         Catch ex As Exception
             MessageBox.Show("The document you intended to read was not found.", "Document not found", _
                             MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Process.Start of a document. Mono starts programs only, so there an existing document goes to xdg-open.
+    ''' </summary>
+    Private Sub StartDocument(ByVal fullName As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix AndAlso IO.File.Exists(fullName) Then
+            Process.Start("xdg-open", """" & fullName & """")
+        Else
+            Process.Start(fullName)
+        End If
     End Sub
 
     Private Sub mnu_File_Backup_Click(sender As Object, e As EventArgs) Handles mnu_File_Backup.Click

@@ -15,7 +15,7 @@ Partial Public Class frm_Start
     ''' </summary>
     Private Sub ViewPresentationPDFToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ViewPresentationPDFToolStripMenuItem.Click
         Try
-            Process.Start(spDocFolder & "Presentation.pdf")
+            StartDocument(spDocFolder & "Presentation.pdf")
         Catch ex As Exception
             MessageBox.Show("The document you intended to read was not found.", "Document not found", _
                             MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -28,7 +28,7 @@ Partial Public Class frm_Start
     ''' </summary>
     Private Sub tsmi_README_Click(sender As System.Object, e As System.EventArgs) Handles tsmi_README.Click
         Try
-            Process.Start(spDocFolder & "READ ME.rtf")
+            StartDocument(spDocFolder & "READ ME.rtf")
         Catch ex As Exception
             MessageBox.Show("The document you intended to read was not found.", "Document not found", _
                             MessageBoxButtons.OK, MessageBoxIcon.Information)

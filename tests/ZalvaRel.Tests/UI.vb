@@ -24,6 +24,16 @@ Public Module UI
         Return f
     End Function
 
+    ''' <summary>Lets the program run until done is True, 20 seconds at most.</summary>
+    Public Sub WaitFor(done As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(20)
+        Pump(100)
+        Do Until done() OrElse Now > until
+            Pump(50)
+        Loop
+        Pump(200)
+    End Sub
+
     ''' <summary>Lets the window system and the program's timers run for a moment.</summary>
     Public Sub Pump(Optional ms As Integer = 300)
         Dim until As Date = Now.AddMilliseconds(ms)
