@@ -146,9 +146,18 @@ Partial Public Module M4
             pCtrl.SuspendLayout()
         Else
             pCtrl.ResumeLayout(True)
+            ' The Refresh that follows repaints every window below on Windows, but only the first level under Mono.
+            InvalidateAll(pCtrl)
         End If
         Return 1
     End Function
+
+    Private Sub InvalidateAll(ByVal ctrl As Control)
+        ctrl.Invalidate()
+        For Each pChild As Control In ctrl.Controls
+            InvalidateAll(pChild)
+        Next
+    End Sub
 
     ''' <summary>
     ''' Cleans a typed race result, penalty or total: keeps the digits and the first decimal

@@ -36,6 +36,18 @@ Partial Public Class frm_OSS
         ColorInputBoxClosed = Color.Gainsboro
         ColorPanelClosed = Color.MistyRose
 
+        ' On the first load the score sheets take the heats, lines and draw of form 4 and the races of form 2.
+        If FirstTimeLoad Then
+            For s As Integer = 1 To Comp.LastFinal()
+                Comp.OssNumHeats(s) = Comp.NumHeats(s)
+                For h As Integer = 1 To Comp.NumHeats(s)
+                    Comp.OssNumLines(s, h) = Comp.NumLines(s, h)
+                    Comp.OsxNumRaces(s, h) = Comp.NumRaces(s)
+                    For l As Integer = 1 To Comp.NumLines(s, h) : Comp.OssDraw(s, h, l) = Comp.Draw(s, h, l) : Next
+                    For r As Integer = 1 To Comp.NumRaces(s) : Comp.OsxRaces(s, h, r) = Comp.RaceName(s, r) : Next
+                Next
+            Next
+        End If
         MaxUsedSessions = Comp.TotNumSessions()
         For s As Integer = 1 To Comp.LastFinal()
             MaxUsedHeats = Math.Max(MaxUsedHeats, Comp.OssNumHeats(s))
