@@ -538,6 +538,13 @@ Partial Public Class frm_OSS
 
 #Region "Widescreen"
     Private Sub AutoUpdateWideScreen(ByVal HeatInProgress As Boolean)
+        ' The wide screen is fed with the live stream, so only while live-stream assist is on.
+        If Comp.AssistLiveStream = False Then Exit Sub
+        Try
+            bgw_UpdateWideScreen.RunWorkerAsync(New WSArguments With {.HeatInProgress = HeatInProgress})
+        Catch ex As InvalidOperationException
+            ' Still busy with the previous status: as UploadLiveStream1, this one is dropped.
+        End Try
     End Sub
 
     ''' <summary>

@@ -32,6 +32,8 @@ Partial Public Class frm_Start
         For Each pFolder As String In {spCompFolder, GP_PrintFolder, spDocFolder, spNationalFlagsFolder, spRaceListFolder}
             IO.Directory.CreateDirectory(pFolder)
         Next
+        ' The results server's folder of this area/country: the region whose code the test upload sends.
+        GP_Country = Globalization.RegionInfo.CurrentRegion.TwoLetterISORegionName
 
         DefaultLogos = New LogoFiles(spDataFolder & "DefaultLogos.txt")
         ImportedLogos = New LogoFiles(spDataFolder & "ImportedLogos.txt")
