@@ -15,10 +15,6 @@ Partial Public Module M12
     'The full name of the file printed last
     Public spFullPrintName As String
 
-    ' The font resolver is set when M12 is first used, so XFonts made from spPaperFontName resolve
-    ' under Mono/Linux before any print helper has run.
-    Private ReadOnly spPaperFontResolverSet As Boolean = EnsureFontResolver()
-
     'Results server: the uploads go to spFtpPathResults & GP_Country & "/" & competition ID & "/"
     Public GP_Country As String = ""
     Public spFtpPathResults As String = My.Settings.FtpRoot & "Results/"

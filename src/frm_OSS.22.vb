@@ -61,7 +61,8 @@ Partial Public Class frm_OSS
     If Not tpAutoTest Then
       Exit Sub
     End If
-
+    ' The part alone, without the options dialog and the summary.
+    PrintSessionResults4(False, CStr(sessionNumber), False, Comp.UseNationalFlags)
 	End Sub
 	Private Sub btn_PrintAddInfoSessions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_PrintAddInfoSessions.Click
     PrintAddInfoCommen("Sessions")

@@ -108,6 +108,10 @@ Partial Public Class frm_OSS
             Next
             BuildTieBreakPanel(p)
         Next
+        ' The results of the closed parts, which the prints read, as closing their last heat found them.
+        For s As Integer = 1 To Comp.SesPreResCreated
+            If Comp.SessionStatus(s) = "Closed" Then FindSessionResults(s)
+        Next
 
         If FirstTimeLoad Then
             DataOK()

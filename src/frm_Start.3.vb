@@ -476,7 +476,7 @@ Partial Public Class frm_Start
         sp_CompDisplayName = Comp.Name & ", " & Comp.Location & ", " & Comp.Duration
 
         ' The print folder path ends with a separator so names can be appended directly.
-        spFullPrintFolderName = GP_PrintFolder & FindFileName(sp_CompFileName, True) & "\"
+        spFullPrintFolderName = GP_PrintFolder & FindFileName(sp_CompFileName, True) & IO.Path.DirectorySeparatorChar
     End Sub
 
     Private Sub PrepareCompPostActions()

@@ -22,6 +22,8 @@ Partial Public Class frm_Start
     Private Sub frm_Start_Load(sender As Object, e As EventArgs) Handles Me.Load
         Dim pSep As Char = IO.Path.DirectorySeparatorChar
         F0 = Me
+        ' The PDF prints' fonts resolve under Mono/Linux from now on.
+        EnsureFontResolver()
 
         spDataFolder = Application.StartupPath & pSep & "Data" & pSep & "Prod" & pSep
         spCompFolder = spDataFolder & "Competitions" & pSep
