@@ -9,11 +9,11 @@ Public Class OssPrintTests
     ''' Stores closed heats into the competition as the score sheets hold them, for parts 1 to
     ''' lastS: in every race a line scores 5 minus its line number, except race 1 where a unit
     ''' scores its own number (u5 scores 5), so every total differs. Parts with CF carry the
-    ''' previous part's total, and the final's draw is the four best grand totals.
+    ''' previous part's total, and a semi-final's or final's draw is the four best grand totals.
     ''' </summary>
     Private Shared Sub StoreClosedHeats(lastS As Integer)
         For s As Integer = 1 To lastS
-            If Comp.isFinal(s) Then
+            If s > Comp.NumSessions Then
                 Dim best = {"u5", "u8", "u6", "u1"}
                 For l As Integer = 1 To 4 : Comp.OssDraw(s, 1, l) = best(l - 1) : Next
             End If
@@ -39,9 +39,10 @@ Public Class OssPrintTests
         Comp.SesPreResCreated = lastS
     End Sub
 
-    ''' <summary>Opens the score sheets once, stores the closed heats of parts 1 to lastS (and what more stores), and opens them again.</summary>
-    Private Shared Function ScoredSheets(f As frm_Start, lastS As Integer, Optional more As Action = Nothing) As frm_OSS
+    ''' <summary>Opens the score sheets once (after setUp), stores the closed heats of parts 1 to lastS (and what more stores), and opens them again.</summary>
+    Private Shared Function ScoredSheets(f As frm_Start, lastS As Integer, Optional more As Action = Nothing, Optional setUp As Action = Nothing) As frm_OSS
         OpenTestComp(f)
+        If setUp IsNot Nothing Then setUp()
         OssTests.OpenScoreSheets(f).Close()
         Pump()
         StoreClosedHeats(lastS)
@@ -226,6 +227,47 @@ Public Class OssPrintTests
             Assert.Equal(1, ImageCount("Results Session 1"))
             Assert.Equal(3, ImageCount("Score Sheets"))
             Assert.Contains("8) Finland 8", PdfLines("Results Session 1"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BothFinalsButton_PrintsTheSecondFinalWithTheFirstCarriedForward()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' A second final of one heat, like the first.
+            Dim oss As frm_OSS = ScoredSheets(f, 4, setUp:=Sub()
+                                                                Comp.NumFinals = 2 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
+                                                                For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
+                                                            End Sub)
+            Assert.Contains(WithDialogs(Sub() oss.btn_PrintFinalsAll.PerformClick()), Function(m) m.EndsWith("/Results all Finals.pdf"))
+            ' Per line: the second final's total, the first final's, and their sum.
+            Assert.Equal({"2nd.", "1st. Grand", "Team Final", "Final Total", "A", "1) Germany 21", "21 42", "2) Wales 20", "20 40"}, PdfLines("Results all Finals").Take(9))
+            Assert.Equal({"Results Session 1", "Results Session 2", "Results 1st. Finals", "Results all Finals"}, PdfLines("Summary Results").Where(Function(l) l.StartsWith("Results")))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SemiFinalButtons_PrintTheSemiFinal()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' A semi-final of one heat before the final.
+            Dim oss As frm_OSS = ScoredSheets(f, 4, setUp:=Sub()
+                                                                Comp.NumSemiFinals = 1 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
+                                                                For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
+                                                            End Sub)
+            Dim msgs = WithDialogs(Sub()
+                                       oss.btn_PrintSemiFinal.PerformClick()
+                                       oss.btn_PrintPSSSemiFinalsOnly.PerformClick()
+                                       oss.btn_PrintAddInfoSemiFinals.PerformClick()
+                                   End Sub)
+            Assert.Equal(4, msgs.Count)
+            Assert.Equal({"Team Total", "1) Germany 21", "2) Wales 20", "3) France 14", "4) Norway 5"}, PdfLines("Results SemiFinals").Take(5))
+            Assert.Equal({"Semi-Final 1", "Germany", "Norway", "Score Sheets SemiFinals"}, PdfLines("Score Sheets SemiFinals").Intersect({"Semi-Final 1", "Germany", "Norway", "Score Sheets SemiFinals"}))
+            Assert.Equal({"Semi-Final 1", "Germany Riding Colours: GER Trainer:"}, PdfLines("Heat Info SemiFinals").Take(2))
         Finally
             f.Close()
         End Try
