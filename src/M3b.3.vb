@@ -502,6 +502,12 @@ Partial Module M3b
                     If OssRRE(cS, cH, cR, cL) <> "" Then Return False
                 Next cL
             Next cR
+            ' In totals-only mode the points are the totals entered for each line.
+            If TotalsOnly Then
+                For cL = 1 To OssNumLines(cS, cH)
+                    If OssTRRE(cS, cH, cL) <> "" Then Return False
+                Next cL
+            End If
             Return True
         End Function
         Public Shared Function HeatHasSomePoints(ByVal cS As Integer, ByVal cH As Integer) As Boolean

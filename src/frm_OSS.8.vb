@@ -76,6 +76,7 @@ Partial Public Class frm_OSS
                 If OSSCompTot(P) = Max Then
                     TempNumb += 1
                     Comp.OssPos(S, H, P) = CStr(GG)
+                    If S = CurrentlyDisplayedSession And H = CurrentlyDisplayedHeat Then tbox_Pos(P).Text = CStr(GG)
                     OSSCompTot(P) = -99
                 End If
             Next
