@@ -414,11 +414,14 @@ Partial Public Class frm_OSS
     End Sub
 
     Private Sub frm_SS_Scroll(ByVal sender As Object, ByVal e As System.Windows.Forms.ScrollEventArgs)
-
+        ' The race names are painted on the panel beside the boxes, so they are painted again where
+        ' the scrolled boxes are now.
+        pnl_FormDataInfo.Invalidate()
     End Sub
 
     Private Sub frm_SS_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-
+        ' The wheel scrolls the panel without a Scroll event.
+        pnl_FormDataInfo.Invalidate()
     End Sub
 
     Private Sub btn_WriteSStoWord_Click(sender As Object, e As EventArgs)
@@ -427,14 +430,21 @@ Partial Public Class frm_OSS
 
 
     Private Sub RegistrateUserInput()
-
+        ' As for penalty points: the cursor leaves the box typed in, and an entry box that is still
+        ' open gets it back at the end of its text (setting Text moved the caret to the start).
+        Dim pBox As TextBox = TryCast(ActiveControl, TextBox)
+        lbl_HeatHeading1.Focus()
+        If pBox IsNot Nothing AndAlso Not pBox.ReadOnly Then
+            pBox.Focus()
+            pBox.SelectionStart = 9
+        End If
     End Sub
     Private Sub RegistratePanelAutoInput(ByVal S As Integer, ByVal H As Integer)
 
     End Sub
 
     Private Sub RegistrateOSSPanelUserInput(ByVal R As Integer, ByVal L As Integer)
-
+        RegistrateUserInput()
     End Sub
     Private Sub RegistrateUserInputPP(ByVal S As Integer, ByVal H As Integer, ByVal L As Integer)
         lbl_HeatHeading1.Focus()

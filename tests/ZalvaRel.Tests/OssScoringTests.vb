@@ -32,6 +32,16 @@ Public Class OssScoringTests
         b.Text = text
     End Sub
 
+    ''' <summary>Types the keys one by one at the cursor, as the keyboard does: a key the box refuses is not inserted.</summary>
+    Private Shared Sub TypeKeys(b As TextBox, keys As String)
+        b.Focus()
+        For Each ch As Char In keys
+            Dim e As New KeyPressEventArgs(ch)
+            GetType(NumbersOnlyTextBox).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {e})
+            If Not e.Handled Then b.SelectedText = ch
+        Next
+    End Sub
+
     ''' <summary>A visible button of the score sheet, by name ("3" is Close Race of race 3) or by the start of its caption.</summary>
     Private Shared Function SheetButton(oss As frm_OSS, nameOrText As String) As Button
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Button).First(Function(b) b.Visible AndAlso (b.Name = nameOrText OrElse (b.Name = "" AndAlso b.Text.StartsWith(nameOrText))))
@@ -180,7 +190,7 @@ Public Class OssScoringTests
             Assert.DoesNotContain(AllControls(oss.pnl_FormDataInfo).OfType(Of NumbersOnlyTextBox), Function(t) t.Visible AndAlso t.Name.Contains("."))
             Dim totals = {"10", "12", "8", "12"}
             For l As Integer = 1 To 4
-                TypeInto(Box(oss, CStr(l)), totals(l - 1))
+                TypeKeys(Box(oss, CStr(l)), totals(l - 1))
             Next
             Assert.Equal({"Closing All Races"}, Captions(WithDialogs(Sub() SheetButton(oss, "Close" & vbLf & "All").PerformClick())))
             Assert.Equal({"Norway 10 10 3 Norway", "Sweden 12 12 1 Sweden", "Denmark 8 8 4 Denmark", "Finland 12 12 1 Finland"},
@@ -226,13 +236,13 @@ Public Class OssScoringTests
         Try
             OpenTestComp(f)
             Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
-            ' Letters never reach a box; pasted text keeps only the number, with the decimal separator of the culture.
-            Dim key As New KeyPressEventArgs("x"c)
-            GetType(NumbersOnlyTextBox).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Box(oss, "1.1"), {key})
-            Assert.True(key.Handled)
-            TypeInto(Box(oss, "1.1"), "3,5x")
+            ' Letters are not taken; split points keep the decimal separator of the culture and the typing goes on after it.
+            TypeKeys(Box(oss, "1.1"), "x3,5x")
             Assert.Equal("3.5", Box(oss, "1.1").Text)
             Assert.Equal("3.5", Comp.OssRRE(1, 1, 1, 1))
+            ' Pasted text keeps only the number.
+            TypeInto(Box(oss, "1.2"), "a2,5b")
+            Assert.Equal("2.5", Comp.OssRRE(1, 1, 1, 2))
             ' A race with a line left empty is not closed.
             Assert.Equal({"Points are missing."}, Captions(FillRace(oss, 1, {"4", "3", "2", ""})))
             Assert.True(Box(oss, "1.4").Focused)
@@ -242,6 +252,34 @@ Public Class OssScoringTests
             Assert.Equal({"Invalid points?", "Closing the race"}, Captions(FillRace(oss, 1, {"4", "4", "2", "1"})))
             Assert.Equal(RaceStatus.Closed, Comp.OssRS(1, 1, 1))
             Assert.Equal({"1", "1", "3", "4"}, Values(Function(l) Comp.OssPos(1, 1, l)))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ScoreSheet_ScrolledOrWheeled_IsPaintedAgain()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Dim p As Panel = oss.pnl_FormDataInfo
+            p.Size = New Size(300, 120)
+            Pump()
+            Dim paints As Integer = 0
+            AddHandler p.Paint, Sub() paints += 1
+            p.AutoScrollPosition = New Point(150, 0)
+            Pump()
+            paints = 0
+            GetType(ScrollableControl).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(p, {New ScrollEventArgs(ScrollEventType.EndScroll, 150, ScrollOrientation.HorizontalScroll)})
+            Pump()
+            Assert.True(paints > 0)
+            paints = 0
+            GetType(Control).GetMethod("OnMouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+                .Invoke(p, {New MouseEventArgs(MouseButtons.None, 0, 10, 10, -120)})
+            Pump()
+            Assert.True(paints > 0)
         Finally
             f.Close()
         End Try
