@@ -285,4 +285,129 @@ Public Class OssScoringTests
         End Try
     End Sub
 
+    ''' <summary>Clicks the button, writing word in the box of the dialog that asks for it.</summary>
+    Private Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
+        Return WithDialogs(Sub() b.PerformClick(),
+                           handler:=Function(d)
+                                        Dim t = AllControls(d).OfType(Of TextBox).FirstOrDefault()
+                                        If t IsNot Nothing Then t.Text = word
+                                        Return False
+                                    End Function)
+    End Function
+
+    Private Shared Function Heading(oss As frm_OSS) As String
+        Return oss.pnl_FormDataInfo.Controls.OfType(Of Label).First().Text
+    End Function
+
+    Private Shared ReadOnly KeyDown As Reflection.MethodInfo = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+    <Fact>
+    Public Sub Heat_ClosedWithoutResults_IsOpenedAgain_OneHeatOpenAtATime()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Assert.Equal({"Heat will be Closed (1,1)"}, Captions(CloseHeat(oss)))
+            Assert.True(oss.btn_OpenHeat.Visible)
+            Show(oss, "1.2")
+            Assert.Empty(WithDialogs(Sub() oss.btn_OpenHeat.PerformClick()))
+            Assert.True(oss.btn_CloseHeat.Visible)
+            Assert.False(Box(oss, "1.1").ReadOnly)
+            ' Only one heat is open at a time.
+            Show(oss, "1.1")
+            Assert.Equal({"Open not Possible"}, Captions(WithDialogs(Sub() oss.btn_OpenHeat.PerformClick())))
+            ' Once heat 2 is closed without results too, heat 1 can be opened again.
+            Show(oss, "1.2")
+            CloseHeat(oss)
+            Show(oss, "1.1")
+            Assert.Empty(WithDialogs(Sub() oss.btn_OpenHeat.PerformClick()))
+            Assert.Equal("Heat is open", oss.pnl_FormDataInfo.Controls.OfType(Of Label).First(Function(l) l.ForeColor = Color.Green).Text)
+            ReadFile()
+            Assert.Equal({HeatStatus.Active, HeatStatus.NotOpenedYet}, {Comp.OssHS(1, 1), Comp.OssHS(1, 2)})
+            Assert.Equal(RaceStatus.Open, Comp.OssRS(1, 1, 1))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Heat_Sorted_ShowsItsLinesInPositionOrder_AndStaysSorted()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            For r As Integer = 1 To 5
+                FillRace(oss, r, {"1", "2", "3", "4"})
+            Next
+            Assert.Equal({"Closing this Heat"}, Captions(CloseHeat(oss)))
+            Assert.Equal({"Sorting this Heat"}, Captions(ClickAndWrite(oss.btn_SortHeat, "SORT")))
+            Assert.Equal({"Finland", "Denmark", "Sweden", "Norway"}, Enumerable.Range(1, 4).Select(Function(l) LineTexts(oss, l).Split(" "c)(0)))
+            Assert.Equal("Finland 4 4 4 8 4 12 4 16 4 20 20 1 Finland", LineTexts(oss, 1))
+            Assert.False(oss.btn_SortHeat.Enabled)
+            ReadFile()
+            Assert.Equal(HeatStatus.ClosedSorted, Comp.OssHS(1, 1))
+            Assert.Equal({"u4", "u3", "u2", "u1"}, Values(Function(l) Comp.OssDraw(1, 1, l)))
+            Assert.Equal({"1", "2", "3", "4"}, Values(Function(l) Comp.OssPos(1, 1, l)))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DeleteAll_ClearsEveryResult_AndTheFirstHeatIsOpenAfterReopen()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            FillRace(oss, 1, {"1", "2", "3", "4"})
+            FillRace(oss, 2, {"1", "2", "3", "4"})
+            ' Only YES deletes.
+            ClickAndWrite(oss.btn_DeleteAll, "No!")
+            Assert.Equal("4", Comp.OssRRE(1, 1, 1, 4))
+            Assert.Equal({"Do you want to delete ?"}, Captions(ClickAndWrite(oss.btn_DeleteAll, "YES")))
+            Assert.DoesNotContain(AllControls(oss.pnl_FormDataInfo), Function(c) c.Visible)
+            oss.Close()
+            Pump()
+            oss = OssTests.OpenScoreSheets(f)
+            Assert.Equal("Session 1, Heat 1", Heading(oss))
+            Assert.Equal("Norway Norway", LineTexts(oss, 1))
+            Assert.False(Box(oss, "1.1").ReadOnly)
+            ReadFile()
+            Assert.Equal({"", "", "", ""}, Values(Function(l) Comp.OssRRE(1, 1, 1, l) & Comp.OssRRE(1, 1, 2, l) & Comp.OssTotal(1, 1, l) & Comp.OssPos(1, 1, l)))
+            Assert.Equal({RaceStatus.Open, RaceStatus.NotOpenedYet}, {Comp.OssRS(1, 1, 1), Comp.OssRS(1, 1, 2)})
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SessionsAndHeats_AreShownByTheirButtonsAndKeys()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            FillRace(oss, 1, {"1", "2", "3", "4"})
+            Show(oss, "1.2")
+            Assert.Equal("Session 1, Heat 2", Heading(oss))
+            Show(oss, "3")
+            Assert.Equal("A-Final", Heading(oss))
+            Show(oss, "1")
+            Assert.Equal("Session 1, Heat 1", Heading(oss))
+            ' Right arrow on a session button goes to session 2.
+            KeyDown.Invoke(oss.pnl_FormDataButtons.Controls.OfType(Of Button).First(Function(b) b.Name = "1"), {New KeyEventArgs(Keys.Right)})
+            Assert.Equal("Session 2, Heat 1", Heading(oss))
+            Show(oss, "1.1")
+            ' Page Up gives the sheet the whole window, Page Down shows the control panel again.
+            KeyDown.Invoke(oss, {New KeyEventArgs(Keys.PageUp)})
+            Assert.False(oss.pnl_FormCtrl.Visible)
+            KeyDown.Invoke(oss, {New KeyEventArgs(Keys.PageDown)})
+            Assert.True(oss.pnl_FormCtrl.Visible)
+            Assert.Equal({"ZalvaRel"}, Captions(WithDialogs(Sub() KeyDown.Invoke(oss, {New KeyEventArgs(Keys.F1)}))))
+            ' F5 shows the results of the last race with all results.
+            Assert.Equal({"View Results"}, Captions(WithDialogs(Sub() KeyDown.Invoke(oss, {New KeyEventArgs(Keys.F5)}))))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
 End Class
