@@ -378,6 +378,8 @@ Partial Module M3b
                         End If
                     Next cL
                 Next cR
+                ' In totals-only mode the points are the totals entered for each line.
+                If TotalsOnly AndAlso Not HeatHasNoPoints(cS, cH) Then Return True
             Next cH
             Return False
         End Function

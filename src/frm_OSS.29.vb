@@ -58,8 +58,8 @@ Partial Public Class frm_OSS
         Me.lbl_CompName = New Label With {.Location = New Point(10, 5), .AutoSize = True, .Font = New Font("Arial", 16, FontStyle.Bold), .Text = "Competition"}
         Me.lbl_CompPlaceDate = New Label With {.Location = New Point(10, 35), .AutoSize = True, .Font = New Font("Arial", 10), .Text = "Place and date"}
         Me.pnl_SaveCloseCtrl = New Panel With {.Location = New Point(890, 10), .Size = New Size(290, 40), .Anchor = AnchorStyles.Top Or AnchorStyles.Right}
-        Me.btn_Save = New Button With {.Location = New Point(5, 5), .Size = New Size(90, 28), .Text = "Save", .Visible = False}
-        Me.btn_Close = New Button With {.Location = New Point(100, 5), .Size = New Size(90, 28), .Text = "Close", .Visible = False}
+        Me.btn_Save = New Button With {.Location = New Point(5, 5), .Size = New Size(90, 28), .Text = "Save"}
+        Me.btn_Close = New Button With {.Location = New Point(100, 5), .Size = New Size(90, 28), .Text = "Close"}
         Me.btn_Ctrl = New Button With {.Location = New Point(195, 5), .Size = New Size(90, 28), .Text = "Controls"}
         Me.pnl_SaveCloseCtrl.Controls.AddRange(New Control() {Me.btn_Save, Me.btn_Close, Me.btn_Ctrl})
         Me.pnl_FormHeader.Controls.AddRange(New Control() {Me.lbl_CompName, Me.lbl_CompPlaceDate, Me.pnl_SaveCloseCtrl})

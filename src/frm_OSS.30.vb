@@ -13,6 +13,13 @@ Partial Public Class frm_OSS
         AddHandler lbl_CompName.Click, AddressOf pnl_FormHeader_Click
         AddHandler lbl_CompPlaceDate.Click, AddressOf pnl_FormHeader_Click
         AddHandler btn_ForceSave.Click, Sub() SaveDefaultMandentoryValues()
+        ' The entry being typed is taken first. The window has no control box (Shown), so it is
+        ' closed with its Close button.
+        AddHandler btn_Save.Click, Sub()
+                                       RegistrateUserInput()
+                                       SaveDefaultMandentoryValues()
+                                   End Sub
+        AddHandler btn_Close.Click, Sub() Me.Close()
     End Sub
 
     ''' <summary>

@@ -192,6 +192,8 @@ Public Class OssScoringTests
             For l As Integer = 1 To 4
                 TypeKeys(Box(oss, CStr(l)), totals(l - 1))
             Next
+            ' Typed totals start the session: Totals only can no longer be turned off.
+            Assert.False(SwitchEnabled(oss, "Totals only"))
             Assert.Equal({"Closing All Races"}, Captions(WithDialogs(Sub() SheetButton(oss, "Close" & vbLf & "All").PerformClick())))
             Assert.Equal({"Norway 10 10 3 Norway", "Sweden 12 12 1 Sweden", "Denmark 8 8 4 Denmark", "Finland 12 12 1 Finland"},
                          Enumerable.Range(1, 4).Select(Function(l) LineTexts(oss, l)))
@@ -405,6 +407,114 @@ Public Class OssScoringTests
             Assert.Equal({"ZalvaRel"}, Captions(WithDialogs(Sub() KeyDown.Invoke(oss, {New KeyEventArgs(Keys.F1)}))))
             ' F5 shows the results of the last race with all results.
             Assert.Equal({"View Results"}, Captions(WithDialogs(Sub() KeyDown.Invoke(oss, {New KeyEventArgs(Keys.F5)}))))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    ''' <summary>Clicks btn (Score Sheet Switches, or a switch of the form) and turns over the switches of the dialog whose captions start with the given texts.</summary>
+    Private Shared Function Switches(click As Action, answer As DialogResult, ParamArray turn As String()) As List(Of String)
+        Return WithDialogs(click, answer,
+                           Function(d)
+                               If TypeOf d Is frm_OSSswitches Then
+                                   For Each c In AllControls(d).OfType(Of CheckBox).Where(Function(x) turn.Any(Function(t) x.Text.StartsWith(t)))
+                                       c.Checked = Not c.Checked
+                                   Next
+                               End If
+                               Return False
+                           End Function)
+    End Function
+
+    ''' <summary>Whether the switch of the dialog, opened by Score Sheet Switches, can be changed.</summary>
+    Private Shared Function SwitchEnabled(oss As frm_OSS, caption As String) As Boolean
+        Dim enabled As Boolean = True
+        WithDialogs(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.Cancel,
+                    Function(d)
+                        enabled = AllControls(d).OfType(Of CheckBox).First(Function(c) c.Text.StartsWith(caption)).Enabled
+                        Return False
+                    End Function)
+        Return enabled
+    End Function
+
+    <Fact>
+    Public Sub Switches_SetByTheDialog_ShownOnTheForm_AndKept()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.OK, "Test mode", "Count back")
+            Assert.True(oss.chbox_OSSTestMode.Checked AndAlso oss.chbox_CountBack.Checked AndAlso Not oss.chbox_PosMode.Checked)
+            Assert.Equal(Color.Red, oss.chbox_OSSTestMode.ForeColor)
+            ' Cancel changes nothing.
+            Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.Cancel, "Test mode")
+            Assert.True(Comp.OSSTestMode)
+            ' Test mode fills a heat and closes its races and the heat without questions.
+            For Each h In {1, 2}
+                Assert.Empty(WithDialogs(Sub() SheetButton(oss, "Fill All").PerformClick()))
+                If h = 1 Then Assert.Equal("Finland 4 4 4 8 4 12 4 16 4 20 20 1 Finland", LineTexts(oss, 4))
+                Assert.Empty(WithDialogs(Sub() oss.btn_CloseHeat.PerformClick()))
+            Next
+            Assert.Equal({HeatStatus.Closed, HeatStatus.Closed, HeatStatus.Active}, {Comp.OssHS(1, 1), Comp.OssHS(1, 2), Comp.OssHS(2, 1)})
+            ' Once session 1 has results, Totals only can no longer be changed.
+            Assert.False(SwitchEnabled(oss, "Totals only"))
+            ' A click on a switch of the form opens the dialog, which decides.
+            Assert.True(oss.chbox_PosMode.Enabled)
+            Switches(Sub()
+                         RaiseMouseDown(oss.chbox_PosMode)
+                         oss.chbox_PosMode.Checked = True
+                     End Sub, DialogResult.Cancel, "Position mode")
+            Assert.False(oss.chbox_PosMode.Checked)
+            Switches(Sub()
+                         RaiseMouseDown(oss.chbox_PosMode)
+                         oss.chbox_PosMode.Checked = True
+                     End Sub, DialogResult.OK, "Position mode", "Test mode")
+            Assert.True(oss.chbox_PosMode.Checked)
+            Assert.False(oss.chbox_OSSTestMode.Checked)
+            oss.Close()
+            Pump()
+            oss = OssTests.OpenScoreSheets(f)
+            Assert.True(oss.chbox_PosMode.Checked AndAlso oss.chbox_CountBack.Checked AndAlso Not oss.chbox_OSSTestMode.Checked)
+            ReadFile()
+            Assert.True(Comp.PosMode AndAlso Comp.OSSCountBack AndAlso Not Comp.OSSTestMode AndAlso Not Comp.TotalsOnly)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveCloseAndHeader_SaveTheSheet_CloseIt_AndShowTheControls()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Dim file As String = Path.Combine(spCompFolder, TestCompFile)
+            Assert.True(oss.btn_Save.Visible AndAlso oss.btn_Close.Visible)
+            ' Save and Force Save write the competition file, with the entry the cursor is still in.
+            For Each save In {oss.btn_Save, oss.btn_ForceSave}
+                TypeKeys(Box(oss, "1.1"), "4")
+                IO.File.Delete(file)
+                save.PerformClick()
+                ReadFile()
+                Assert.Equal("4", Comp.OssRRE(1, 1, 1, 1))
+                Assert.True(Comp.FormIsSaved(5))
+                TypeInto(Box(oss, "1.1"), "")
+            Next
+            ' Controls gives the sheet the whole window and back; a click on the competition's name, place or date shows the controls.
+            oss.btn_Ctrl.PerformClick()
+            Assert.False(oss.pnl_FormCtrl.Visible)
+            oss.btn_Ctrl.PerformClick()
+            Assert.True(oss.pnl_FormCtrl.Visible)
+            For Each l In {oss.lbl_CompName, oss.lbl_CompPlaceDate}
+                oss.btn_Ctrl.PerformClick()
+                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l, {EventArgs.Empty})
+                Assert.True(oss.pnl_FormCtrl.Visible)
+            Next
+            TypeKeys(Box(oss, "1.1"), "3")
+            oss.btn_Close.PerformClick()
+            Pump()
+            Assert.Null(Frm(1, 5))
+            oss = OssTests.OpenScoreSheets(f)
+            Assert.Equal("3", Box(oss, "1.1").Text)
         Finally
             f.Close()
         End Try
