@@ -63,10 +63,15 @@ Public Class OssScoringTests
 
     ''' <summary>Clicks Close this Heat and writes CLOSE in the box that asks for it.</summary>
     Private Shared Function CloseHeat(oss As frm_OSS) As List(Of String)
-        Return WithDialogs(Sub() oss.btn_CloseHeat.PerformClick(),
+        Return ClickAndWrite(oss.btn_CloseHeat, "CLOSE")
+    End Function
+
+    ''' <summary>Clicks the button, writing word in the box of the dialog that asks for it.</summary>
+    Private Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
+        Return WithDialogs(Sub() b.PerformClick(),
                            handler:=Function(d)
                                         Dim t = AllControls(d).OfType(Of TextBox).FirstOrDefault()
-                                        If t IsNot Nothing Then t.Text = "CLOSE"
+                                        If t IsNot Nothing Then t.Text = word
                                         Return False
                                     End Function)
     End Function
@@ -286,16 +291,6 @@ Public Class OssScoringTests
             f.Close()
         End Try
     End Sub
-
-    ''' <summary>Clicks the button, writing word in the box of the dialog that asks for it.</summary>
-    Private Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
-        Return WithDialogs(Sub() b.PerformClick(),
-                           handler:=Function(d)
-                                        Dim t = AllControls(d).OfType(Of TextBox).FirstOrDefault()
-                                        If t IsNot Nothing Then t.Text = word
-                                        Return False
-                                    End Function)
-    End Function
 
     Private Shared Function Heading(oss As frm_OSS) As String
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Label).First().Text
