@@ -22,7 +22,7 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>The visible entry box of the score sheet with the given name ("race.line" for race results, "line" for totals).</summary>
-    Private Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
+    Friend Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
         Return AllControls(oss.pnl_FormDataInfo).OfType(Of NumbersOnlyTextBox).First(Function(t) t.Visible AndAlso t.Name = name)
     End Function
 
@@ -43,26 +43,28 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>A visible button of the score sheet, by name ("3" is Close Race of race 3) or by the start of its caption.</summary>
-    Private Shared Function SheetButton(oss As frm_OSS, nameOrText As String) As Button
+    Friend Shared Function SheetButton(oss As frm_OSS, nameOrText As String) As Button
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Button).First(Function(b) b.Visible AndAlso (b.Name = nameOrText OrElse (b.Name = "" AndAlso b.Text.StartsWith(nameOrText))))
     End Function
 
     ''' <summary>Types the results of race r line by line and clicks its Close Race button; the dialogs get answer.</summary>
-    Private Shared Function FillRace(oss As frm_OSS, r As Integer, results As String(), Optional answer As DialogResult = DialogResult.OK) As List(Of String)
+    Friend Shared Function FillRace(oss As frm_OSS, r As Integer, results As String(), Optional answer As DialogResult = DialogResult.OK) As List(Of String)
         For l As Integer = 1 To results.Length
             TypeInto(Box(oss, r & "." & l), results(l - 1))
         Next
         Return WithDialogs(Sub() SheetButton(oss, CStr(r)).PerformClick(), answer)
     End Function
 
-    ''' <summary>Clicks a session ("2") or heat ("1.2") button above the score sheet.</summary>
-    Private Shared Sub Show(oss As frm_OSS, name As String)
-        oss.pnl_FormDataButtons.Controls.OfType(Of Button).First(Function(b) b.Name = name).PerformClick()
+    ''' <summary>Clicks a session ("2") or heat ("1.2") button above the score sheet; the click takes the cursor out of the sheet, as a mouse click does.</summary>
+    Friend Shared Sub Show(oss As frm_OSS, name As String)
+        Dim button = oss.pnl_FormDataButtons.Controls.OfType(Of Button).First(Function(b) b.Name = name)
+        button.Focus()
+        button.PerformClick()
         Pump(100)
     End Sub
 
     ''' <summary>Clicks Close this Heat and writes CLOSE in the box that asks for it.</summary>
-    Private Shared Function CloseHeat(oss As frm_OSS) As List(Of String)
+    Friend Shared Function CloseHeat(oss As frm_OSS) As List(Of String)
         Return ClickAndWrite(oss.btn_CloseHeat, "CLOSE")
     End Function
 
@@ -77,18 +79,18 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>The texts of the visible, not empty boxes of line l of the sheet, left to right: team, results, sums, PP, total, CF, GT, position, team.</summary>
-    Private Shared Function LineTexts(oss As frm_OSS, l As Integer) As String
+    Friend Shared Function LineTexts(oss As frm_OSS, l As Integer) As String
         Dim top As Integer = AllControls(oss.pnl_FormDataInfo).First(Function(t) t.Visible AndAlso t.GetType() Is GetType(TextBox) AndAlso t.Name = "1." & l).Top
         Return String.Join(" ", AllControls(oss.pnl_FormDataInfo).OfType(Of TextBox).Where(Function(t) t.Visible AndAlso t.Top = top AndAlso t.Text <> "") _
             .OrderBy(Function(t) t.Left).Select(Function(t) t.Text))
     End Function
 
-    Private Shared Function Captions(msgs As List(Of String)) As String()
+    Friend Shared Function Captions(msgs As List(Of String)) As String()
         Return msgs.Select(Function(m) m.Split(":"c)(0)).ToArray()
     End Function
 
     ''' <summary>Reads the competition file into Comp, as the program does when it opens the competition.</summary>
-    Private Shared Sub ReadFile()
+    Friend Shared Sub ReadFile()
         Dim success As Boolean
         xReadCompFile(TestCompFile, CC(1), success)
         Assert.True(success)
@@ -141,7 +143,7 @@ Public Class OssScoringTests
         End Try
     End Sub
 
-    Private Shared Function Values(get1 As Func(Of Integer, String)) As String()
+    Friend Shared Function Values(get1 As Func(Of Integer, String)) As String()
         Return Enumerable.Range(1, 4).Select(get1).ToArray()
     End Function
 
