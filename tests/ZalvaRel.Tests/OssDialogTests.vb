@@ -5,8 +5,9 @@ Imports S = ZalvaRel.Tests.OssScoringTests
 <Collection("UI")>
 Public Class OssDialogTests
 
-    ''' <summary>Fills the five races of the shown heat, the lines scoring 1, 2, 3 and 4 points, and closes it.</summary>
-    Private Shared Sub FillAndCloseHeat(oss As frm_OSS)
+    ''' <summary>Fills the five races of heat h of session 1, the lines scoring 1, 2, 3 and 4 points, and closes it.</summary>
+    Private Shared Sub FillAndCloseHeat(oss As frm_OSS, Optional h As Integer = 1)
+        S.Show(oss, "1." & h)
         For r As Integer = 1 To 5
             S.FillRace(oss, r, {"1", "2", "3", "4"})
         Next
@@ -48,7 +49,8 @@ Public Class OssDialogTests
             Assert.Equal({"Configure Start Time and Arena", "Configure Start Time and Arena"}, S.Captions(msgs))
             Dim rows As String() = Nothing
             InDialog(Of frm_TimeArena)(oss.btn_ConfAddHeatInfo, Sub(d) rows = TimeArenaRows(d), DialogResult.Cancel)
-            Assert.Equal({"Default:", "Session 1, Heat 1:", "Session 1, Heat 2:", "Session 2, Heat 1:", "Session 2, Heat 2:", "A-Final:"}.Length, rows.Length)
+            ' The defaults, the four heats of the sessions and the final.
+            Assert.Equal(6, rows.Length)
             Assert.Equal("Saturday 10:30 Main Arena", rows(2))
             Assert.Equal("Saturday 10:30 Arena 2", rows(5))
             S.ReadFile()
@@ -152,6 +154,95 @@ Public Class OssDialogTests
             ' The results after race 2: position, team, points in race 2 and total, best first; equal totals share a position.
             Assert.Equal({"View Results: Session 1, Heat 1, Race 2  Close"}, msgs)
             Assert.Equal({"1 Finland 3 7", "2 Norway 4 5", "3 Sweden 2 4", "3 Denmark 1 4"}, rows)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Corrections_Cancelled_ChangeNothing_PenaltiesAndNamesCarryToTheNextSession()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            FillAndCloseHeat(oss)
+            FillAndCloseHeat(oss, 2)
+            Dim finland = Comp.OssDraw(1, 1, 4)
+            Dim cf As Func(Of String) = Function() Enumerable.Range(1, 2).SelectMany(Function(h) Enumerable.Range(1, 4).Where(Function(l) Comp.OssDraw(2, h, l) = finland).Select(Function(l) Comp.OssCF(2, h, l))).Single()
+            Assert.Equal("20", cf())
+            ' Cancel leaves the results as they were.
+            InDialog(Of frm_ChOss0)(oss.btn_ScoreSheetCorrections,
+                                    Sub(d)
+                                        AllControls(d).OfType(Of ComboBox).First().SelectedIndex = 0
+                                        AllControls(d).OfType(Of DataGridView).First().Rows(3).Cells(2).Value = "1"
+                                    End Sub, DialogResult.Cancel)
+            Assert.Equal({"5", "10", "15", "20"}, S.Values(Function(l) Comp.OssTotal(1, 1, l)))
+            ' 3 penalty points for Finland in heat 1 and a new name for Norway, then Save.
+            Correct(oss, 0, {3, 7, "3"}, {0, 1, "Norge"})
+            S.ReadFile()
+            Assert.True(Comp.OssUsePP(1, 1))
+            Assert.Equal({"5", "10", "15", "17"}, S.Values(Function(l) Comp.OssTotal(1, 1, l)))
+            Assert.Equal("17", cf())
+            Assert.Equal("Norge", Comp.OssUnitName(1, 1, 1))
+            S.Show(oss, "1.1")
+            Assert.Equal("Norge 1 1 1 2 1 3 1 4 1 5 5 4 Norge", S.LineTexts(oss, 1))
+            Assert.Equal("Finland 4 4 4 8 4 12 4 16 4 20 3 17 1 Finland", S.LineTexts(oss, 4))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TimeAndArena_UnsetShowNine_CancelKeepsThem()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Dim rows As String() = Nothing
+            ' Cancel in the dialog, or at the question whether to save, changes nothing.
+            For Each a In {({DialogResult.Cancel, DialogResult.OK}), ({DialogResult.OK, DialogResult.Cancel})}
+                WithDialogs(Sub() oss.btn_ConfAddHeatInfo.PerformClick(), a(1),
+                            Function(d)
+                                If TypeOf d IsNot frm_TimeArena Then Return False
+                                rows = TimeArenaRows(CType(d, frm_TimeArena))
+                                AllControls(d).OfType(Of TextBox).Last().Text = "Arena 2"
+                                Press(d, a(0))
+                                Return True
+                            End Function)
+                Assert.Equal(Enumerable.Repeat(" 09:00 ", 6), rows)
+                Assert.Equal("", Comp.HeatArena(3, 1))
+            Next
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HatColours_CancelKeepsThem_PredefinedSequenceRestoresThem()
+        Dim f As frm_Start = StartProgram()
+        Try
+            OpenTestComp(f)
+            Dim oss As frm_OSS = OssTests.OpenScoreSheets(f)
+            Dim change = Function(answer As DialogResult, seq As Boolean) WithDialogs(
+                Sub() oss.btn_ConfHatColor.PerformClick(), answer,
+                Function(d)
+                    If TypeOf d Is frm_ConfHatCols Then
+                        AllControls(d).OfType(Of Button).First(Function(b) b.Text.StartsWith("Change")).PerformClick()
+                        If seq Then AllControls(d).OfType(Of Button).First(Function(b) b.Text.StartsWith("Use")).PerformClick()
+                    ElseIf TypeOf d Is frm_PreDefCols Then
+                        AllControls(d).OfType(Of ListBox).First().SelectedItem = "Orange"
+                        Press(d, DialogResult.OK)
+                        Return True
+                    End If
+                    Return False
+                End Function)
+            change(DialogResult.Cancel, False)
+            Assert.Equal("Red", Comp.OSSTPIHatColName(1))
+            change(DialogResult.OK, False)
+            Assert.Equal("Orange", Comp.OSSTPIHatColName(1))
+            change(DialogResult.OK, True)
+            S.ReadFile()
+            Assert.Equal({"Red", "Blue"}, {Comp.OSSTPIHatColName(1), Comp.OSSTPIHatColName(2)})
         Finally
             f.Close()
         End Try
