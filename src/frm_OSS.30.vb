@@ -144,7 +144,7 @@ Partial Public Class frm_OSS
             MsgBox("The draw of this Heat is not ready yet.", MsgBoxStyle.Information, "Open not Possible")
         Else
             ' As when CloseHeat opens the next heat: CF first, then the heat and its first race.
-            If (Comp.isSession(S) Or Comp.isSemiFinal(S)) And Comp.hasCF(S) Then UpdateCF(S, H)
+            If Comp.hasCF(S) Then UpdateCF(S, H)
             Comp.OssHS(S, H) = HeatStatus.Active
             Comp.OssRS(S, H, 1) = RaceStatus.Open
             WriteCompFile(sp_CompFileName)
