@@ -434,6 +434,7 @@ SkipSection1:
                     If IsNumeric(Comp.TBeFGroup(cH, i)) AndAlso M4.GPC_StrToInt(Comp.TBeFGroup(cH, i)) = CurTBeFGroup Then
                         'This is a TBeF Group Member.  Clear its position.
                         Comp.OssPos(cS, cH, i) = ""
+                        If cS = CurrentlyDisplayedSession And cH = CurrentlyDisplayedHeat Then tbox_Pos(i).Text = ""
                     End If
                 Next i
             ElseIf TBeFGroupPopulated(CurTBeFGroup) Then
@@ -451,6 +452,7 @@ SkipSection1:
                                 ' missing, later passes match nothing and numbering stops there.
                                 If tmpTBeFGroup(TmpLine) = CStr(CurTBeFGroup) And tmpTBeFPos(TmpLine) = CStr(TmpLayer) Then
                                     Comp.OssPos(cS, cH, TmpLine) = CStr(TmpTeamPosition)
+                                    If cS = CurrentlyDisplayedSession And cH = CurrentlyDisplayedHeat Then tbox_Pos(TmpLine).Text = CStr(TmpTeamPosition)
                                     TmpLayer = TmpLayer + 1
                                     TmpTeamPosition = TmpTeamPosition + 1
                                     Exit For

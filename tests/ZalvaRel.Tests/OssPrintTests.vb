@@ -52,7 +52,7 @@ Public Class OssPrintTests
     End Function
 
     ''' <summary>The lines of the PDF in the print folder in the order they were drawn (pdftotext -raw).</summary>
-    Private Shared Function PdfLines(name As String) As String()
+    Friend Shared Function PdfLines(name As String) As String()
         Return Run("pdftotext", "-raw """ & spFullPrintFolderName & name & ".pdf"" -").Split({vbLf, vbFormFeed}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 

@@ -5,7 +5,7 @@ Imports ZalvaRel.M12
 Public Class OssScoringTests
 
     ''' <summary>Opens Score Sheets for the first time, ticking the switches whose captions start with the given texts.</summary>
-    Private Shared Function OpenWithSwitches(f As frm_Start, ParamArray switches As String()) As frm_OSS
+    Friend Shared Function OpenWithSwitches(f As frm_Start, ParamArray switches As String()) As frm_OSS
         WithDialogs(Sub()
                         f.M5.PerformClick()
                         Pump(1500)
@@ -22,18 +22,18 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>The visible entry box of the score sheet with the given name ("race.line" for race results, "line" for totals).</summary>
-    Private Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
+    Friend Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
         Return AllControls(oss.pnl_FormDataInfo).OfType(Of NumbersOnlyTextBox).First(Function(t) t.Visible AndAlso t.Name = name)
     End Function
 
     ''' <summary>Puts the cursor in the box and types text, as a user does.</summary>
-    Private Shared Sub TypeInto(b As TextBox, text As String)
+    Friend Shared Sub TypeInto(b As TextBox, text As String)
         b.Focus()
         b.Text = text
     End Sub
 
     ''' <summary>Types the keys one by one at the cursor, as the keyboard does: a key the box refuses is not inserted.</summary>
-    Private Shared Sub TypeKeys(b As TextBox, keys As String)
+    Friend Shared Sub TypeKeys(b As TextBox, keys As String)
         b.Focus()
         For Each ch As Char In keys
             Dim e As New KeyPressEventArgs(ch)
@@ -43,12 +43,12 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>A visible button of the score sheet, by name ("3" is Close Race of race 3) or by the start of its caption.</summary>
-    Private Shared Function SheetButton(oss As frm_OSS, nameOrText As String) As Button
+    Friend Shared Function SheetButton(oss As frm_OSS, nameOrText As String) As Button
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Button).First(Function(b) b.Visible AndAlso (b.Name = nameOrText OrElse (b.Name = "" AndAlso b.Text.StartsWith(nameOrText))))
     End Function
 
     ''' <summary>Types the results of race r line by line and clicks its Close Race button; the dialogs get answer.</summary>
-    Private Shared Function FillRace(oss As frm_OSS, r As Integer, results As String(), Optional answer As DialogResult = DialogResult.OK) As List(Of String)
+    Friend Shared Function FillRace(oss As frm_OSS, r As Integer, results As String(), Optional answer As DialogResult = DialogResult.OK) As List(Of String)
         For l As Integer = 1 To results.Length
             TypeInto(Box(oss, r & "." & l), results(l - 1))
         Next
@@ -56,18 +56,18 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>Clicks a session ("2") or heat ("1.2") button above the score sheet.</summary>
-    Private Shared Sub Show(oss As frm_OSS, name As String)
+    Friend Shared Sub Show(oss As frm_OSS, name As String)
         oss.pnl_FormDataButtons.Controls.OfType(Of Button).First(Function(b) b.Name = name).PerformClick()
         Pump(100)
     End Sub
 
     ''' <summary>Clicks Close this Heat and writes CLOSE in the box that asks for it.</summary>
-    Private Shared Function CloseHeat(oss As frm_OSS) As List(Of String)
+    Friend Shared Function CloseHeat(oss As frm_OSS) As List(Of String)
         Return ClickAndWrite(oss.btn_CloseHeat, "CLOSE")
     End Function
 
     ''' <summary>Clicks the button, writing word in the box of the dialog that asks for it.</summary>
-    Private Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
+    Friend Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
         Return WithDialogs(Sub() b.PerformClick(),
                            handler:=Function(d)
                                         Dim t = AllControls(d).OfType(Of TextBox).FirstOrDefault()
@@ -77,18 +77,18 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>The texts of the visible, not empty boxes of line l of the sheet, left to right: team, results, sums, PP, total, CF, GT, position, team.</summary>
-    Private Shared Function LineTexts(oss As frm_OSS, l As Integer) As String
+    Friend Shared Function LineTexts(oss As frm_OSS, l As Integer) As String
         Dim top As Integer = AllControls(oss.pnl_FormDataInfo).First(Function(t) t.Visible AndAlso t.GetType() Is GetType(TextBox) AndAlso t.Name = "1." & l).Top
         Return String.Join(" ", AllControls(oss.pnl_FormDataInfo).OfType(Of TextBox).Where(Function(t) t.Visible AndAlso t.Top = top AndAlso t.Text <> "") _
             .OrderBy(Function(t) t.Left).Select(Function(t) t.Text))
     End Function
 
-    Private Shared Function Captions(msgs As List(Of String)) As String()
+    Friend Shared Function Captions(msgs As List(Of String)) As String()
         Return msgs.Select(Function(m) m.Split(":"c)(0)).ToArray()
     End Function
 
     ''' <summary>Reads the competition file into Comp, as the program does when it opens the competition.</summary>
-    Private Shared Sub ReadFile()
+    Friend Shared Sub ReadFile()
         Dim success As Boolean
         xReadCompFile(TestCompFile, CC(1), success)
         Assert.True(success)
@@ -141,7 +141,7 @@ Public Class OssScoringTests
         End Try
     End Sub
 
-    Private Shared Function Values(get1 As Func(Of Integer, String)) As String()
+    Friend Shared Function Values(get1 As Func(Of Integer, String)) As String()
         Return Enumerable.Range(1, 4).Select(get1).ToArray()
     End Function
 
@@ -180,7 +180,7 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>A mouse press on a check box, which the score sheet's switches wait for before they act on a change.</summary>
-    Private Shared Sub RaiseMouseDown(c As Control)
+    Friend Shared Sub RaiseMouseDown(c As Control)
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
             .Invoke(c, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
     End Sub
@@ -292,7 +292,7 @@ Public Class OssScoringTests
         End Try
     End Sub
 
-    Private Shared Function Heading(oss As frm_OSS) As String
+    Friend Shared Function Heading(oss As frm_OSS) As String
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Label).First().Text
     End Function
 
@@ -408,7 +408,7 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>Clicks btn (Score Sheet Switches, or a switch of the form) and turns over the switches of the dialog whose captions start with the given texts.</summary>
-    Private Shared Function Switches(click As Action, answer As DialogResult, ParamArray turn As String()) As List(Of String)
+    Friend Shared Function Switches(click As Action, answer As DialogResult, ParamArray turn As String()) As List(Of String)
         Return WithDialogs(click, answer,
                            Function(d)
                                If TypeOf d Is frm_OSSswitches Then

@@ -1,0 +1,220 @@
+Imports ZalvaRel.M12
+Imports ZalvaRel.M14
+Imports ZalvaRel.Tests.OssScoringTests
+
+''' <summary>
+''' Scoring a competition through to the finals on the score sheets, frm_OSS: the tie-breaks
+''' before the semi-finals (TB1) and the finals (TB2), the tie-break in a final (TBeF), count
+''' back, semi-finals by seeding or by draw, lower finals and two finals.
+''' </summary>
+<Collection("UI")>
+Public Class OssFinalsTests
+
+    ''' <summary>
+    ''' Opens the score sheets for the first time after setUp changed the competition, answering
+    ''' the (semi-)finals dialog with conf (OK as it stands when Nothing) and ticking the switches
+    ''' whose captions start with the given texts.
+    ''' </summary>
+    Private Shared Function FirstOpen(f As frm_Start, setUp As Action, conf As Action(Of Form), ParamArray switches As String()) As frm_OSS
+        OpenTestComp(f)
+        If setUp IsNot Nothing Then setUp()
+        WithDialogs(Sub()
+                        f.M5.PerformClick()
+                        Pump(1500)
+                    End Sub,
+                    handler:=Function(d)
+                                 If TypeOf d Is frm_ConfFin AndAlso conf IsNot Nothing Then conf(d)
+                                 If TypeOf d Is frm_OSSswitches Then
+                                     For Each c In AllControls(d).OfType(Of CheckBox).Where(Function(x) switches.Any(Function(s) x.Text.StartsWith(s)))
+                                         c.Checked = True
+                                     Next
+                                 End If
+                                 Return False
+                             End Function)
+        Return CType(Frm(1, 5), frm_OSS)
+    End Function
+
+    ''' <summary>A semi-final before the final: the semi-final takes the final's place and the final, one heat of 4 lines, comes after it.</summary>
+    Private Shared Sub AddSemiFinal()
+        Comp.NumSemiFinals = 1 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
+        For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
+    End Sub
+
+    ''' <summary>
+    ''' Types the set-up into the (semi-)finals dialog: lower finals, the lines of each semi-final
+    ''' heat and of each final heat (their counts are the heats).
+    ''' </summary>
+    Private Shared Function SetUpFinals(lower As Boolean, semiLines As Integer(), finalLines As Integer()) As Action(Of Form)
+        Return Sub(d)
+                   AllControls(d).OfType(Of CheckBox).First().Checked = lower
+                   AllControls(d).OfType(Of NumericUpDown).First().Value = semiLines.Length
+                   Dim boxes = AllControls(d).OfType(Of NumericUpDown).ToList()
+                   boxes(semiLines.Length + 1).Value = finalLines.Length
+                   boxes = AllControls(d).OfType(Of NumericUpDown).ToList()
+                   For Each v In semiLines.Concat(finalLines).Select(Function(n, i) New With {n, i})
+                       boxes(v.i + 1 + If(v.i < semiLines.Length, 0, 1)).Value = v.n
+                   Next
+               End Sub
+    End Function
+
+    ''' <summary>Shows heat h of part s, opens it when it waits to be opened, fills it with Fill All (test mode) and closes it.</summary>
+    Private Shared Function PlayHeat(oss As frm_OSS, s As Integer, h As Integer) As List(Of String)
+        Show(oss, s & "." & h)
+        Dim m As New List(Of String)
+        If oss.btn_OpenHeat.Visible Then m.AddRange(WithDialogs(Sub() oss.btn_OpenHeat.PerformClick()))
+        m.AddRange(WithDialogs(Sub() SheetButton(oss, "Fill All").PerformClick()))
+        m.AddRange(WithDialogs(Sub() oss.btn_CloseHeat.PerformClick()))
+        Return m
+    End Function
+
+    ''' <summary>
+    ''' Plays both sessions with Fill All. Their grand totals: Sweden 30, France 27, Denmark 26,
+    ''' Finland 25, Ireland 25, Wales 24, Germany 24, Norway 19.
+    ''' </summary>
+    Private Shared Function PlaySessions(oss As frm_OSS) As String()
+        Dim m As New List(Of String)
+        For s As Integer = 1 To 2
+            For h As Integer = 1 To 2 : m.AddRange(PlayHeat(oss, s, h)) : Next
+        Next
+        Return Captions(m)
+    End Function
+
+    ''' <summary>Clicks the button of tie-break panel p (1 before the semi-finals, 2 before the finals) and returns the panel.</summary>
+    Private Shared Function ShowTieBreak(oss As frm_OSS, p As Integer) As Panel
+        Dim buttons = oss.pnl_FormDataButtons.Controls.OfType(Of Button).Where(Function(b) b.Visible AndAlso b.Text = "Tie Break").OrderBy(Function(b) b.Left)
+        Dim tbButton As Button = If(p = 1, buttons.First(), buttons.Last())
+        tbButton.PerformClick()
+        Return oss.pnl_FormData.Controls.OfType(Of Panel).First(Function(x) x.Visible AndAlso x.Controls.OfType(Of ComboBox).Any())
+    End Function
+
+    ''' <summary>The members of the tie-break panel as shown, one "position name points" a member, top to bottom.</summary>
+    Private Shared Function Members(tb As Panel) As String()
+        Return tb.Controls.OfType(Of ComboBox).OrderBy(Function(c) c.Top).Select(Function(c) String.Join(" ",
+            {c.Text}.Concat(tb.Controls.OfType(Of Label).Where(Function(l) l.Top = c.Top).OrderBy(Function(l) l.Left).Select(Function(l) l.Text))).Trim()).ToArray()
+    End Function
+
+    ''' <summary>Chooses the positions of the members in their boxes, top to bottom, as a user picks them from the list.</summary>
+    Private Shared Function SetPositions(tb As Panel, ParamArray positions As String()) As List(Of String)
+        Return WithDialogs(Sub()
+                               For Each x In tb.Controls.OfType(Of ComboBox).OrderBy(Function(c) c.Top).Zip(positions, Function(c, p) New With {c, p})
+                                   x.c.Focus()
+                                   x.c.SelectedIndex = x.c.Items.IndexOf(x.p)
+                               Next
+                           End Sub)
+    End Function
+
+    ''' <summary>Clicks Close this TB group, writing CLOSE where the dialog asks for it.</summary>
+    Private Shared Function CloseGroup(tb As Panel) As String()
+        Return Captions(ClickAndWrite(tb.Controls.OfType(Of Button).First(Function(b) b.Text.StartsWith("Close this TB group")), "CLOSE"))
+    End Function
+
+    ''' <summary>The teams of heat h of part s as the score sheet shows them, line by line.</summary>
+    Private Shared Function Teams(oss As frm_OSS, s As Integer, h As Integer) As String()
+        Show(oss, s & "." & h)
+        Return Enumerable.Range(1, Comp.OssNumLines(s, h)).Select(Function(l) LineTexts(oss, l).Split(" "c)(0)).ToArray()
+    End Function
+
+    ''' <summary>The units drawn into heat h of part s, as the competition file holds them.</summary>
+    Private Shared Function Drawn(s As Integer, h As Integer) As String()
+        Return Enumerable.Range(1, Comp.OssNumLines(s, h)).Select(Function(l) Comp.OssDraw(s, h, l)).ToArray()
+    End Function
+
+    ''' <summary>Closes the score sheets, opens them again and reads the competition file.</summary>
+    Private Shared Function Reopen(f As frm_Start, oss As frm_OSS) As frm_OSS
+        oss.btn_Save.PerformClick()
+        oss.btn_Close.PerformClick()
+        Pump()
+        oss = OssTests.OpenScoreSheets(f)
+        ReadFile()
+        Return oss
+    End Function
+
+    <Fact>
+    Public Sub TieBreakBeforeTheFinals_PositionsAndClose_PutTheWinnerInTheFinal()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode")
+            Assert.Contains("Tie Break / Run Off!", PlaySessions(oss))
+            Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.OK, "Test mode")
+            ' Finland and Ireland tie at 25 for the last line of the final, which waits for them.
+            Assert.Equal("uTB", Comp.OssDraw(3, 1, 4))
+            Dim tb As Panel = ShowTieBreak(oss, 2)
+            Assert.Equal({"Finland 25", "Ireland 25"}, Members(tb))
+            Assert.Empty(SetPositions(tb, "2", "1"))
+            oss = Reopen(f, oss)
+            tb = ShowTieBreak(oss, 2)
+            Assert.Equal({"2 Finland 25", "1 Ireland 25"}, Members(tb))
+            Assert.Equal({"Closing a Tie Break Group", "Please Note"}, CloseGroup(tb))
+            Assert.Equal({"Sweden", "France", "Denmark", "Ireland"}, Teams(oss, 3, 1))
+            oss = Reopen(f, oss)
+            Assert.Equal({"Sweden", "France", "Denmark", "Ireland"}, Teams(oss, 3, 1))
+            Assert.Equal({"1 Ireland 25", "2 Finland 25"}, Members(ShowTieBreak(oss, 2)))
+            Assert.True(Comp.TB2_Status = TBStatus.Closed AndAlso Comp.TB2_Processed(1))
+            Assert.Equal({"u2", "u6", "u3", "u7"}, Drawn(3, 1))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TieBreakBeforeTheSemiFinals_PositionsAndClose_PutTheWinnerInTheSemiFinal()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' Six teams go on to two semi-finals of three lines.
+            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {3, 3}, {4}), "Test mode")
+            Assert.Contains("Tie Break / Run Off!", PlaySessions(oss))
+            ' Wales and Germany tie at 24 for the sixth place.
+            Assert.Equal({"u6", "u4", "uTB"}, Drawn(3, 2))
+            Dim tb As Panel = ShowTieBreak(oss, 1)
+            Assert.Equal({"Wales 24", "Germany 24"}, Members(tb))
+            SetPositions(tb, "2", "1")
+            Assert.Equal({"Please Note"}, CloseGroup(tb))
+            Assert.Equal({"France", "Finland", "Germany"}, Teams(oss, 3, 2))
+            oss = Reopen(f, oss)
+            Assert.Equal({"France", "Finland", "Germany"}, Teams(oss, 3, 2))
+            Assert.Equal({"1 Germany 24", "2 Wales 24"}, Members(ShowTieBreak(oss, 1)))
+            Assert.True(Comp.TB1_Status = TBStatus.Closed AndAlso Not Comp.TB2_Exists)
+            Assert.Equal({"u6", "u4", "u5"}, Drawn(3, 2))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TieBreakInTheFinal_PositionsDecide_TheFinalClosesOnlyWithThem()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode")
+            PlaySessions(oss)
+            Dim tb As Panel = ShowTieBreak(oss, 2)
+            SetPositions(tb, "1", "2")
+            CloseGroup(tb)
+            Show(oss, "3.1")
+            WithDialogs(Sub() oss.btn_OpenHeat.PerformClick())
+            Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.OK, "Test mode")
+            ' Sweden and France both score 16 in the final.
+            Dim results = {({"4", "3", "2", "1"}), ({"3", "4", "2", "1"}), ({"4", "3", "2", "1"}), ({"3", "4", "2", "1"}), ({"2", "2", "4", "1"})}
+            Dim msgs As New List(Of String)
+            For r As Integer = 1 To 5 : msgs.AddRange(FillRace(oss, r, results(r - 1))) : Next
+            Assert.Equal("Tie-Break in Final", Captions(msgs).Last())
+            Dim boxes = AllControls(oss.pnl_FormDataInfo).OfType(Of ComboBox).Where(Function(c) c.Visible).ToList()
+            Assert.Equal({"1", "2"}, boxes.Select(Function(c) c.Name))
+            Assert.Equal({"Close not Possible (TBeF) (3,1)"}, Captions(CloseHeat(oss)))
+            For Each c In boxes
+                c.Focus()
+                c.SelectedIndex = c.Items.IndexOf(If(c.Name = "1", "2", "1"))
+            Next
+            Assert.Equal({"Sweden 4 4 3 7 4 11 3 14 2 16 16 2 Sweden", "France 3 3 4 7 3 10 4 14 2 16 16 1 France"}, {LineTexts(oss, 1), LineTexts(oss, 2)})
+            Assert.Equal({"Closing this Heat", "Using TBeF values to Resolve the Final Summaries (S3 H1)"}, Captions(CloseHeat(oss)))
+            WithDialogs(Sub() oss.btn_PrintFinals1.PerformClick())
+            Assert.Equal({"1) France 16", "2) Sweden 16", "3) Denmark 12", "4) Finland 5"}, OssPrintTests.PdfLines("Results Finals").Skip(2).Take(4))
+            oss = Reopen(f, oss)
+            Assert.Equal({"2", "1", "", ""}, Enumerable.Range(1, 4).Select(Function(l) Comp.TBeFPos(1, l)))
+            Assert.Equal({"2", "1", "3", "4"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssPos(3, 1, l)))
+            Assert.Equal(HeatStatus.Closed, Comp.OssHS(3, 1))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+End Class
