@@ -519,12 +519,19 @@ Partial Public Class frm_OSS
                 ' is visited.
                 If t < Comp.OssNumLines(Comp.FirstSemiFinal(), h) Then t = Comp.OssNumLines(Comp.FirstSemiFinal(), h)
             Next h
+            ' Seeding deals the qualifiers out in their ranking; by draw (rbtn_SFDraw) in an order drawn by lot.
+            Dim Lot As New List(Of Integer)
+            For h = 1 To Comp.OssNumHeats(Comp.FirstSemiFinal()) : Lot.AddRange(Enumerable.Range(Lot.Count + 1, Comp.OssNumLines(Comp.FirstSemiFinal(), h))) : Next h
+            If Comp.SFPopMethod = SFPopulationMethod.Draw Then
+                Randomize()
+                Lot = Lot.OrderBy(Function(x) Rnd()).ToList()
+            End If
             e = 0
             For SesL = 1 To t
                 For SesH = 1 To Comp.OssNumHeats(Comp.FirstSemiFinal())
                     If SesL <= Comp.OssNumLines(Comp.FirstSemiFinal(), SesH) Then
                         e += 1
-                        Comp.OssDraw(Comp.FirstSemiFinal(), SesH, SesL) = SesPreResUnitID(Comp.LastSession(), e)
+                        Comp.OssDraw(Comp.FirstSemiFinal(), SesH, SesL) = SesPreResUnitID(Comp.LastSession(), Lot(e - 1))
                     End If
                 Next SesH
             Next SesL

@@ -217,4 +217,127 @@ Public Class OssFinalsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub CountBack_On_FillsTheTieBreakPositions_TheGroupIsClosedByHand()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode", "Count back")
+            Assert.Equal("Count Back Succeeded.", PlaySessions(oss).Last())
+            ' Finland won 5 races of the sessions, Ireland 2.
+            Dim tb As Panel = ShowTieBreak(oss, 2)
+            Assert.Equal({"1 Finland 25", "2 Ireland 25"}, Members(tb))
+            Assert.Equal("uTB", Comp.OssDraw(3, 1, 4))
+            CloseGroup(tb)
+            Assert.Equal({"Sweden", "France", "Denmark", "Finland"}, Teams(oss, 3, 1))
+            oss = Reopen(f, oss)
+            Assert.Equal({"1", "2"}, {Comp.TB2_Pos(1, 1), Comp.TB2_Pos(1, 2)})
+            Assert.Equal("u4", Comp.OssDraw(3, 1, 4))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SemiFinalsBySeeding_ThroughToTheLastFinal()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {4, 4}, {4}), "Test mode")
+            Assert.True(oss.rbtn_SFSeeding.Checked)
+            PlaySessions(oss)
+            ' The ranking is dealt out over the heats: places 1, 3, 5, 7 and 2, 4, 6, 8.
+            Assert.Equal({"Sweden", "Denmark", "Ireland", "Germany"}, Teams(oss, 3, 1))
+            Assert.Equal({"France", "Finland", "Wales", "Norway"}, Teams(oss, 3, 2))
+            PlayHeat(oss, 3, 1)
+            PlayHeat(oss, 3, 2)
+            ' The four best of the semi-finals go on: 20, 15, 14 and 13 points.
+            Assert.Equal({"Germany", "Ireland", "Norway", "Wales"}, Teams(oss, 4, 1))
+            PlayHeat(oss, 4, 1)
+            Assert.Equal("Wales 4 4 4 8 4 12 4 16 4 20 20 1 Wales", LineTexts(oss, 4))
+            oss = Reopen(f, oss)
+            Assert.Equal({"u5", "u7", "u1", "u8"}, Drawn(4, 1))
+            Assert.Equal({"4", "3", "2", "1"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssPos(4, 1, l)))
+            Assert.Equal({HeatStatus.Closed, HeatStatus.Closed, HeatStatus.Closed}, {Comp.OssHS(3, 1), Comp.OssHS(3, 2), Comp.OssHS(4, 1)})
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SemiFinalsByDraw_TheQualifiersAreDrawnIntoTheHeats()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {4, 4}, {4}), "Test mode")
+            oss.rbtn_SFDraw.PerformClick()
+            PlaySessions(oss)
+            Dim units = Drawn(3, 1).Concat(Drawn(3, 2)).ToArray()
+            ' Every team is drawn once; the seeding's order comes out by chance once in 40320 draws.
+            Assert.Equal({"u1", "u2", "u3", "u4", "u5", "u6", "u7", "u8"}, units.OrderBy(Function(u) u))
+            Assert.NotEqual({"u2", "u3", "u7", "u5", "u6", "u4", "u8", "u1"}, units)
+            Dim shown = Teams(oss, 3, 1).Concat(Teams(oss, 3, 2)).ToArray()
+            oss = Reopen(f, oss)
+            Assert.True(oss.rbtn_SFDraw.Checked)
+            Assert.Equal(SFPopulationMethod.Draw, CType(Comp.SFPopMethod, SFPopulationMethod))
+            Assert.Equal(shown, Teams(oss, 3, 1).Concat(Teams(oss, 3, 2)))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LowerFinals_BFinalFromTheSemiFinals_CFinalFromTheSessions()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' Six go on to the semi-finals; the A final takes their best four, the B final the
+            ' other two, the C final the two left out after the sessions.
+            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(True, {3, 3}, {4, 2, 2}), "Test mode")
+            Assert.True(Comp.LowerFinals)
+            PlaySessions(oss)
+            Dim tb As Panel = ShowTieBreak(oss, 1)
+            SetPositions(tb, "2", "1")
+            CloseGroup(tb)
+            Assert.Equal({"Wales", "Norway"}, Teams(oss, 4, 3))
+            PlayHeat(oss, 3, 1)
+            PlayHeat(oss, 3, 2)
+            Assert.Equal({"Ireland", "Finland", "Denmark", "Germany"}, Teams(oss, 4, 1))
+            ' The B final keeps the semi-final points of its teams and is closed with them.
+            Assert.Equal({"France", "Sweden"}, Teams(oss, 4, 2))
+            Assert.Equal({"France 1 1 2 3 3 6 1 7 2 9 9 1 France", "Sweden 1 1 1 2 1 3 1 4 1 5 5 2 Sweden"}, {LineTexts(oss, 1), LineTexts(oss, 2)})
+            PlayHeat(oss, 4, 1)
+            PlayHeat(oss, 4, 3)
+            oss = Reopen(f, oss)
+            Assert.Equal({"u6", "u2"}, Drawn(4, 2))
+            Assert.Equal({"u8", "u1"}, Drawn(4, 3))
+            Assert.Equal({HeatStatus.Closed, HeatStatus.ClosedSorted, HeatStatus.Closed}, {Comp.OssHS(4, 1), Comp.OssHS(4, 2), Comp.OssHS(4, 3)})
+            Assert.Equal({"2", "1"}, {Comp.OssPos(4, 3, 1), Comp.OssPos(4, 3, 2)})
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TwoFinals_TheSecondCarriesTheFirstForward()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, Sub()
+                                                  Comp.NumFinals = 2 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
+                                                  For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
+                                              End Sub, Nothing, "Test mode")
+            PlaySessions(oss)
+            Dim tb As Panel = ShowTieBreak(oss, 2)
+            SetPositions(tb, "2", "1")
+            CloseGroup(tb)
+            Assert.Equal({"Sweden", "France", "Denmark", "Ireland"}, Teams(oss, 4, 1))
+            PlayHeat(oss, 3, 1)
+            Assert.Empty(PlayHeat(oss, 4, 1))
+            ' Each line: the second final's points, its total, the first final's total and their sum.
+            Assert.Equal("Ireland 4 4 4 8 4 12 4 16 4 20 20 20 40 1 Ireland", LineTexts(oss, 4))
+            oss = Reopen(f, oss)
+            Assert.Equal({"5", "10", "15", "20"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssCF(4, 1, l)))
+            Assert.Equal({"10", "20", "30", "40"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssGT(4, 1, l)))
+            Assert.Equal(HeatStatus.Closed, Comp.OssHS(4, 1))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
 End Class
