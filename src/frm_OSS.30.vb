@@ -143,7 +143,7 @@ Partial Public Class frm_OSS
         ElseIf Comp.OssDraw(S, H, 1) = "" Then
             MsgBox("The draw of this Heat is not ready yet.", MsgBoxStyle.Information, "Open not Possible")
         Else
-            ' As when CloseHeat opens the next heat: CF first, then the heat and its first race.
+            ' As when CloseHeat opens the next heat: CF first (a final that carries points forward too), then the heat and its first race.
             If Comp.hasCF(S) Then UpdateCF(S, H)
             Comp.OssHS(S, H) = HeatStatus.Active
             Comp.OssRS(S, H, 1) = RaceStatus.Open

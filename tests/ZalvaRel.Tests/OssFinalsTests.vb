@@ -10,49 +10,25 @@ Imports ZalvaRel.Tests.OssScoringTests
 <Collection("UI")>
 Public Class OssFinalsTests
 
-    ''' <summary>
-    ''' Opens the score sheets for the first time after setUp changed the competition, answering
-    ''' the (semi-)finals dialog with conf (OK as it stands when Nothing) and ticking the switches
-    ''' whose captions start with the given texts.
-    ''' </summary>
-    Private Shared Function FirstOpen(f As frm_Start, setUp As Action, conf As Action(Of Form), ParamArray switches As String()) As frm_OSS
+    ''' <summary>Opens the score sheets for the first time after setUp changed the competition, ticking the switches whose captions start with the given texts.</summary>
+    Private Shared Function FirstOpen(f As frm_Start, setUp As Action, ParamArray switches As String()) As frm_OSS
         OpenTestComp(f)
         If setUp IsNot Nothing Then setUp()
-        WithDialogs(Sub()
-                        f.M5.PerformClick()
-                        Pump(1500)
-                    End Sub,
-                    handler:=Function(d)
-                                 If TypeOf d Is frm_ConfFin AndAlso conf IsNot Nothing Then conf(d)
-                                 If TypeOf d Is frm_OSSswitches Then
-                                     For Each c In AllControls(d).OfType(Of CheckBox).Where(Function(x) switches.Any(Function(s) x.Text.StartsWith(s)))
-                                         c.Checked = True
-                                     Next
-                                 End If
-                                 Return False
-                             End Function)
-        Return CType(Frm(1, 5), frm_OSS)
+        Return OpenWithSwitches(f, switches)
     End Function
 
-    ''' <summary>A semi-final before the final: the semi-final takes the final's place and the final, one heat of 4 lines, comes after it.</summary>
-    Private Shared Sub AddSemiFinal()
-        Comp.NumSemiFinals = 1 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
-        For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
-    End Sub
-
     ''' <summary>
-    ''' Types the set-up into the (semi-)finals dialog: lower finals, the lines of each semi-final
-    ''' heat and of each final heat (their counts are the heats).
+    ''' A semi-final before the final, as the first load's dialog then offers it: the semi-final
+    ''' takes the final's place with heats of semiLines lines, the finals after it have heats of
+    ''' finalLines lines and 5 races; lower finals when lower.
     ''' </summary>
-    Private Shared Function SetUpFinals(lower As Boolean, semiLines As Integer(), finalLines As Integer()) As Action(Of Form)
-        Return Sub(d)
-                   AllControls(d).OfType(Of CheckBox).First().Checked = lower
-                   AllControls(d).OfType(Of NumericUpDown).First().Value = semiLines.Length
-                   Dim boxes = AllControls(d).OfType(Of NumericUpDown).ToList()
-                   boxes(semiLines.Length + 1).Value = finalLines.Length
-                   boxes = AllControls(d).OfType(Of NumericUpDown).ToList()
-                   For Each v In semiLines.Concat(finalLines).Select(Function(n, i) New With {n, i})
-                       boxes(v.i + 1 + If(v.i < semiLines.Length, 0, 1)).Value = v.n
+    Private Shared Function SemiFinals(lower As Boolean, semiLines As Integer(), finalLines As Integer()) As Action
+        Return Sub()
+                   Comp.NumSemiFinals = 1 : Comp.LowerFinals = lower : Comp.NumRaces(4) = 5
+                   For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
+                   For Each p In {New With {.s = 3, .lines = semiLines}, New With {.s = 4, .lines = finalLines}}
+                       Comp.NumHeats(p.s) = p.lines.Length
+                       For h As Integer = 1 To p.lines.Length : Comp.NumLines(p.s, h) = p.lines(h - 1) : Next
                    Next
                End Sub
     End Function
@@ -119,7 +95,7 @@ Public Class OssFinalsTests
         Return Enumerable.Range(1, Comp.OssNumLines(s, h)).Select(Function(l) Comp.OssDraw(s, h, l)).ToArray()
     End Function
 
-    ''' <summary>Closes the score sheets, opens them again and reads the competition file.</summary>
+    ''' <summary>Saves and closes the score sheets, opens them again and reads the competition file.</summary>
     Private Shared Function Reopen(f As frm_Start, oss As frm_OSS) As frm_OSS
         oss.btn_Save.PerformClick()
         oss.btn_Close.PerformClick()
@@ -133,7 +109,7 @@ Public Class OssFinalsTests
     Public Sub TieBreakBeforeTheFinals_PositionsAndClose_PutTheWinnerInTheFinal()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, "Test mode")
             Assert.Contains("Tie Break / Run Off!", PlaySessions(oss))
             Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.OK, "Test mode")
             ' Finland and Ireland tie at 25 for the last line of the final, which waits for them.
@@ -161,7 +137,7 @@ Public Class OssFinalsTests
         Dim f As frm_Start = StartProgram()
         Try
             ' Six teams go on to two semi-finals of three lines.
-            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {3, 3}, {4}), "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {3, 3}, {4}), "Test mode")
             Assert.Contains("Tie Break / Run Off!", PlaySessions(oss))
             ' Wales and Germany tie at 24 for the sixth place.
             Assert.Equal({"u6", "u4", "uTB"}, Drawn(3, 2))
@@ -184,7 +160,7 @@ Public Class OssFinalsTests
     Public Sub TieBreakInTheFinal_PositionsDecide_TheFinalClosesOnlyWithThem()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, "Test mode")
             PlaySessions(oss)
             Dim tb As Panel = ShowTieBreak(oss, 2)
             SetPositions(tb, "1", "2")
@@ -221,7 +197,7 @@ Public Class OssFinalsTests
     Public Sub CountBack_On_FillsTheTieBreakPositions_TheGroupIsClosedByHand()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = FirstOpen(f, Nothing, Nothing, "Test mode", "Count back")
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, "Test mode", "Count back")
             Assert.Equal("Count Back Succeeded.", PlaySessions(oss).Last())
             ' Finland won 5 races of the sessions, Ireland 2.
             Dim tb As Panel = ShowTieBreak(oss, 2)
@@ -241,7 +217,7 @@ Public Class OssFinalsTests
     Public Sub SemiFinalsBySeeding_ThroughToTheLastFinal()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {4, 4}, {4}), "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {4, 4}, {4}), "Test mode")
             Assert.True(oss.rbtn_SFSeeding.Checked)
             PlaySessions(oss)
             ' The ranking is dealt out over the heats: places 1, 3, 5, 7 and 2, 4, 6, 8.
@@ -266,7 +242,7 @@ Public Class OssFinalsTests
     Public Sub SemiFinalsByDraw_TheQualifiersAreDrawnIntoTheHeats()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(False, {4, 4}, {4}), "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {4, 4}, {4}), "Test mode")
             oss.rbtn_SFDraw.PerformClick()
             PlaySessions(oss)
             Dim units = Drawn(3, 1).Concat(Drawn(3, 2)).ToArray()
@@ -289,7 +265,7 @@ Public Class OssFinalsTests
         Try
             ' Six go on to the semi-finals; the A final takes their best four, the B final the
             ' other two, the C final the two left out after the sessions.
-            Dim oss As frm_OSS = FirstOpen(f, AddressOf AddSemiFinal, SetUpFinals(True, {3, 3}, {4, 2, 2}), "Test mode")
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(True, {3, 3}, {4, 2, 2}), "Test mode")
             Assert.True(Comp.LowerFinals)
             PlaySessions(oss)
             Dim tb As Panel = ShowTieBreak(oss, 1)
@@ -321,7 +297,7 @@ Public Class OssFinalsTests
             Dim oss As frm_OSS = FirstOpen(f, Sub()
                                                   Comp.NumFinals = 2 : Comp.NumHeats(4) = 1 : Comp.NumLines(4, 1) = 4 : Comp.NumRaces(4) = 5
                                                   For r As Integer = 1 To 5 : Comp.RaceName(4, r) = Comp.RaceName(3, r) : Next
-                                              End Sub, Nothing, "Test mode")
+                                              End Sub, "Test mode")
             PlaySessions(oss)
             Dim tb As Panel = ShowTieBreak(oss, 2)
             SetPositions(tb, "2", "1")
@@ -335,6 +311,85 @@ Public Class OssFinalsTests
             Assert.Equal({"5", "10", "15", "20"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssCF(4, 1, l)))
             Assert.Equal({"10", "20", "30", "40"}, Enumerable.Range(1, 4).Select(Function(l) Comp.OssGT(4, 1, l)))
             Assert.Equal(HeatStatus.Closed, Comp.OssHS(4, 1))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TieBreakPositions_RepeatedOrMissingAreRefused_TheGroupIsOrderedByThem()
+        Dim f As frm_Start = StartProgram()
+        Try
+            Dim oss As frm_OSS = FirstOpen(f, Nothing, "Test mode")
+            PlaySessions(oss)
+            Dim tb As Panel = ShowTieBreak(oss, 2)
+            Assert.Equal({"The position 1 is already in use!"}, SetPositions(tb, "1", "1").Select(Function(m) m.Split(":"c)(1).Trim()))
+            Assert.Equal({"1 Finland 25", "Ireland 25"}, Members(tb))
+            Assert.Equal({"ZalvaRel"}, CloseGroup(tb))
+            Assert.Equal(TBStatus.Active, Comp.TB2_Status)
+            SetPositions(tb, "2", "1")
+            CloseGroup(tb)
+            ' Closed, the group lists its members in the order of their positions and takes no more changes.
+            Assert.Equal({"1 Ireland 25", "2 Finland 25"}, Members(tb))
+            Assert.DoesNotContain(tb.Controls.Cast(Of Control).Where(Function(c) TypeOf c Is ComboBox OrElse c.Text.StartsWith("Close this")), Function(c) c.Enabled)
+            Assert.Equal({"Closed", "Closed"}, tb.Controls.OfType(Of Label).Where(Function(l) l.Text = "Closed" OrElse l.Text = "Open").Select(Function(l) l.Text))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CountBack_DecidesOnTheMostFirstPlaces_ThenTheMostSecondPlaces()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' Two semi-finals of three lines, a final of three lines.
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {3, 3}, {3}), "Test mode", "Count back")
+            PlaySessions(oss)
+            ' Before the semi-finals Wales and Germany each won 2 races; Germany was second 3 times, Wales once.
+            Dim tb As Panel = ShowTieBreak(oss, 1)
+            Assert.Equal({"1 Germany 24", "2 Wales 24"}, Members(tb))
+            CloseGroup(tb)
+            PlayHeat(oss, 3, 1)
+            ' Before the final Germany won 2 races of its semi-final, Denmark none.
+            Assert.Equal("Count Back Succeeded.", Captions(PlayHeat(oss, 3, 2)).Last())
+            tb = ShowTieBreak(oss, 2)
+            Assert.Equal({"1 Germany 10", "2 Denmark 10"}, Members(tb))
+            CloseGroup(tb)
+            Assert.Equal({"Ireland", "Finland", "Germany"}, Teams(oss, 4, 1))
+            ' In the final (count back of its tie as the test parameter tpTB0 allows) Ireland won 2 races, Finland none.
+            tpTB0 = True
+            WithDialogs(Sub() oss.btn_OpenHeat.PerformClick())
+            Switches(Sub() oss.btn_OssSwitches.PerformClick(), DialogResult.OK, "Test mode")
+            Dim results = {({"3", "2", "1"}), ({"3", "2", "1"}), ({"1", "2", "3"}), ({"1", "2", "3"}), ({"2", "2", "3"})}
+            For r As Integer = 1 To 5 : FillRace(oss, r, results(r - 1)) : Next
+            Assert.Equal({"1", "2", ""}, Enumerable.Range(1, 3).Select(Function(l) Comp.TBeFPos(1, l)))
+            Assert.Equal({"Ireland 3 3 3 6 1 7 1 8 2 10 10 2 Ireland", "Finland 2 2 2 4 2 6 2 8 2 10 10 3 Finland"}, {LineTexts(oss, 1), LineTexts(oss, 2)})
+            CloseHeat(oss)
+            ReadFile()
+            Assert.Equal({"2", "3", "1"}, Enumerable.Range(1, 3).Select(Function(l) Comp.OssPos(4, 1, l)))
+        Finally
+            tpTB0 = False
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SemiFinalPopulation_SeedingDealsTheRankingOverTheHeats_DrawTakesTheSameTeamsByLot()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' Five go on to two semi-finals of three and two lines.
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {3, 2}, {4}), "Test mode")
+            PlaySessions(oss)
+            Assert.Equal({"Sweden", "Denmark", "Ireland"}, Teams(oss, 3, 1))
+            Assert.Equal({"France", "Finland"}, Teams(oss, 3, 2))
+            ' Configure (Semi-)Finals fills the semi-finals again by the method chosen.
+            For Each method In {oss.rbtn_SFDraw, oss.rbtn_SFSeeding}
+                method.PerformClick()
+                Assert.Contains("Tie-Break and (Semi)-Finals are Reset", Captions(WithDialogs(Sub() oss.btn_ConfirmSemiAndFinals.PerformClick())))
+                Dim units = Drawn(3, 1).Concat(Drawn(3, 2))
+                Assert.Equal({"u2", "u3", "u4", "u6", "u7"}, units.OrderBy(Function(u) u))
+                If method Is oss.rbtn_SFSeeding Then Assert.Equal({"u2", "u3", "u7", "u6", "u4"}, units)
+            Next
         Finally
             f.Close()
         End Try

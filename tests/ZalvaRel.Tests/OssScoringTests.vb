@@ -22,18 +22,18 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>The visible entry box of the score sheet with the given name ("race.line" for race results, "line" for totals).</summary>
-    Friend Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
+    Private Shared Function Box(oss As frm_OSS, name As String) As NumbersOnlyTextBox
         Return AllControls(oss.pnl_FormDataInfo).OfType(Of NumbersOnlyTextBox).First(Function(t) t.Visible AndAlso t.Name = name)
     End Function
 
     ''' <summary>Puts the cursor in the box and types text, as a user does.</summary>
-    Friend Shared Sub TypeInto(b As TextBox, text As String)
+    Private Shared Sub TypeInto(b As TextBox, text As String)
         b.Focus()
         b.Text = text
     End Sub
 
     ''' <summary>Types the keys one by one at the cursor, as the keyboard does: a key the box refuses is not inserted.</summary>
-    Friend Shared Sub TypeKeys(b As TextBox, keys As String)
+    Private Shared Sub TypeKeys(b As TextBox, keys As String)
         b.Focus()
         For Each ch As Char In keys
             Dim e As New KeyPressEventArgs(ch)
@@ -141,7 +141,7 @@ Public Class OssScoringTests
         End Try
     End Sub
 
-    Friend Shared Function Values(get1 As Func(Of Integer, String)) As String()
+    Private Shared Function Values(get1 As Func(Of Integer, String)) As String()
         Return Enumerable.Range(1, 4).Select(get1).ToArray()
     End Function
 
@@ -180,7 +180,7 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>A mouse press on a check box, which the score sheet's switches wait for before they act on a change.</summary>
-    Friend Shared Sub RaiseMouseDown(c As Control)
+    Private Shared Sub RaiseMouseDown(c As Control)
         GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
             .Invoke(c, {New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0)})
     End Sub
@@ -292,7 +292,7 @@ Public Class OssScoringTests
         End Try
     End Sub
 
-    Friend Shared Function Heading(oss As frm_OSS) As String
+    Private Shared Function Heading(oss As frm_OSS) As String
         Return oss.pnl_FormDataInfo.Controls.OfType(Of Label).First().Text
     End Function
 
