@@ -5,7 +5,7 @@ Imports ZalvaRel.M12
 Public Class OssScoringTests
 
     ''' <summary>Opens Score Sheets for the first time, ticking the switches whose captions start with the given texts.</summary>
-    Private Shared Function OpenWithSwitches(f As frm_Start, ParamArray switches As String()) As frm_OSS
+    Friend Shared Function OpenWithSwitches(f As frm_Start, ParamArray switches As String()) As frm_OSS
         WithDialogs(Sub()
                         f.M5.PerformClick()
                         Pump(1500)
@@ -69,7 +69,7 @@ Public Class OssScoringTests
     End Function
 
     ''' <summary>Clicks the button, writing word in the box of the dialog that asks for it.</summary>
-    Private Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
+    Friend Shared Function ClickAndWrite(b As Button, word As String) As List(Of String)
         Return WithDialogs(Sub() b.PerformClick(),
                            handler:=Function(d)
                                         Dim t = AllControls(d).OfType(Of TextBox).FirstOrDefault()
@@ -410,7 +410,7 @@ Public Class OssScoringTests
     End Sub
 
     ''' <summary>Clicks btn (Score Sheet Switches, or a switch of the form) and turns over the switches of the dialog whose captions start with the given texts.</summary>
-    Private Shared Function Switches(click As Action, answer As DialogResult, ParamArray turn As String()) As List(Of String)
+    Friend Shared Function Switches(click As Action, answer As DialogResult, ParamArray turn As String()) As List(Of String)
         Return WithDialogs(click, answer,
                            Function(d)
                                If TypeOf d Is frm_OSSswitches Then
