@@ -19,6 +19,9 @@ Partial Public Class frm_Start
         Dim pCompFolder As String
         Dim pCompFolderLength As Integer
         Dim NewFullCompFileName, OldFullCompFileName As String
+        ' The program's own format (Comp.SaveComp460x) keeps name, location and date under these labels.
+        Dim pLabels() As String = {"Name, Key=N/A, Value=", "Location, Key=N/A, Value=", "Duration, Key=N/A, Value="}
+        Dim pLabelLines() As Integer
 
         'Get the Competitions filenames 
         Try
@@ -47,6 +50,10 @@ Partial Public Class frm_Start
                 ' this shortened ID.
                 sCompID = Strings.Right(sCompID, 21)
                 Value = temp(0)
+                If Value = "460" AndAlso temp(1).StartsWith("FormIsSaved, ") Then
+                    Value = "460x"
+                    pLabelLines = pLabels.Select(Function(l) Array.FindIndex(temp, Function(s) s.StartsWith(l))).ToArray()
+                End If
                 Select Case Value
                     Case "40", "41", "42"
                         sCompCheckSum = temp(3)
@@ -58,6 +65,10 @@ Partial Public Class frm_Start
                         sFileCompName = temp(5)
                         sFileCompLocation = temp(6)
                         sCompFileDateType = temp(7)
+                    Case "460x"
+                        sFileCompName = Mid(temp(pLabelLines(0)), pLabels(0).Length + 1)
+                        sFileCompLocation = Mid(temp(pLabelLines(1)), pLabels(1).Length + 1)
+                        sCompFileDateType = Mid(temp(pLabelLines(2)), pLabels(2).Length + 1)
                     Case Else
                         MsgBox("Error! Unknown file format (Sub VerifyCompFileNames)")
                 End Select
@@ -94,6 +105,10 @@ Partial Public Class frm_Start
                             temp(5) = sFileCompName
                             temp(6) = sFileCompLocation
                             temp(7) = sCompFileDateType
+                        Case "460x"
+                            temp(pLabelLines(0)) = pLabels(0) & sFileCompName
+                            temp(pLabelLines(1)) = pLabels(1) & sFileCompLocation
+                            temp(pLabelLines(2)) = pLabels(2) & sCompFileDateType
                         Case Else
                             If tpAutoTest Then
                                 MsgBox("Error! Unknown format")
@@ -183,12 +198,12 @@ Partial Public Class frm_Start
                     Try
                         If NameIsInvalid Then
                             If NameWasChanged Then
-                                File.WriteAllLines(NewFullCompFileName, temp)
+                                File.WriteAllText(NewFullCompFileName, Join(temp, vbCrLf) & vbCrLf)
                             Else
-                                File.WriteAllLines(OldFullCompFileName, temp)
+                                File.WriteAllText(OldFullCompFileName, Join(temp, vbCrLf) & vbCrLf)
                             End If
                         Else
-                            File.WriteAllLines(OldFullCompFileName, temp)
+                            File.WriteAllText(OldFullCompFileName, Join(temp, vbCrLf) & vbCrLf)
                         End If
                     Catch ex As Exception
                         If tpAutoTest Then

@@ -31,6 +31,49 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Start_FillsEmptyNameParts_OfOwnFormatFiles_FromTheirNameAndLocation()
+        Dim comps As String = Path.Combine(Application.StartupPath, "Data", "Prod", "Competitions")
+        Dim print As String = Path.Combine(Application.StartupPath, "Data", "Prod", "Print")
+        Dim data As String = Path.Combine(Application.StartupPath, "Data")
+        If Directory.Exists(data) Then Directory.Delete(data, True)
+        Directory.CreateDirectory(comps)
+        Dim own = Sub(file As String, name As String, place As String, duration As String)
+                      IO.File.WriteAllText(Path.Combine(comps, file), IO.File.ReadAllText(Path.Combine(TestData, TestCompFile)) _
+                          .Replace("Comp20261214120000000", Strings.Left(file, 21)).Replace("Value=Test Cup", "Value=" & name) _
+                          .Replace("Location, Key=N/A, Value=Oslo", "Location, Key=N/A, Value=" & place).Replace("14 Dec 2026", duration))
+                  End Sub
+        own("Comp20261216000000000~Ski Relay~~20261216.dat", "Ski Relay", "Geilo", "16 Dec 2026")
+        own("Comp20261215000000000~~Bergen~20261215.dat", "Fjell Cup", "Bergen", "15 Dec 2026")
+        own("Comp20261217000000000~Polar Cup~Tromso~20261217.dat", "Polar Cup", "", "17 Dec 2026")
+        Directory.CreateDirectory(Path.Combine(print, "Comp20261216000000000~Ski Relay~~20261216"))
+        Directory.CreateDirectory(Path.Combine(print, "Comp20261215000000000~~Bergen~20261215"))
+        Dim f As frm_Start = Nothing
+        Dim start = Function() WithDialogs(Sub()
+                                               f = New frm_Start
+                                               f.Show()
+                                               Pump()
+                                           End Sub)
+        start()
+        Try
+            Assert.Equal({"Comp20261215000000000~Fjell Cup~Bergen~20261215.dat", "Comp20261216000000000~Ski Relay~Geilo~20261216.dat",
+                          "Comp20261217000000000~Polar Cup~Tromso~20261217.dat"},
+                         Directory.GetFiles(comps).Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n))
+            Assert.True(Directory.Exists(Path.Combine(print, "Comp20261216000000000~Ski Relay~Geilo~20261216")))
+            Assert.True(Directory.Exists(Path.Combine(print, "Comp20261215000000000~Fjell Cup~Bergen~20261215")))
+            ' Sorted by name: Fjell Cup, Polar Cup (its empty Location filled from the file name), Ski Relay.
+            For Each c In {"Fjell Cup, Bergen, 15 Dec 2026", "Polar Cup, Tromso, 17 Dec 2026", "Ski Relay, Geilo, 16 Dec 2026"}.Select(Function(t, i) (t, i))
+                OpenTestComp(f, c.i)
+                Assert.Equal(c.t, Frm(1, 1).Text)
+                f.tsmi_FileCloseComp.PerformClick()
+            Next
+            f.Close()
+            Assert.DoesNotContain(start(), Function(m) m.Contains("invalid name"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MenuForms_OpenInsideMainWindow_EnabledAndHighlighted()
         Dim f As frm_Start = StartProgram()
         Try

@@ -95,12 +95,12 @@ Public Module UI
         Return parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
-    ''' <summary>Opens the test competition through File > Open Competition, choosing it in the dialog.</summary>
-    Public Sub OpenTestComp(f As frm_Start)
+    ''' <summary>Opens the test competition (or the list's item) through File > Open Competition, choosing it in the dialog.</summary>
+    Public Sub OpenTestComp(f As frm_Start, Optional item As Integer = 0)
         WithDialogs(Sub() f.tsmi_File_OpenComp.PerformClick(),
                     handler:=Function(d)
                                  If TypeOf d IsNot frm_OpnComp Then Return False
-                                 AllControls(d).OfType(Of ListView).First().Items(0).Selected = True
+                                 AllControls(d).OfType(Of ListView).First().Items(item).Selected = True
                                  AllControls(d).OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
                                  Return True
                              End Function)
