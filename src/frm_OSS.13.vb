@@ -523,8 +523,22 @@ Partial Public Class frm_OSS
             Dim Lot As New List(Of Integer)
             For h = 1 To Comp.OssNumHeats(Comp.FirstSemiFinal()) : Lot.AddRange(Enumerable.Range(Lot.Count + 1, Comp.OssNumLines(Comp.FirstSemiFinal(), h))) : Next h
             If Comp.SFPopMethod = SFPopulationMethod.Draw Then
-                Randomize()
-                Lot = Lot.OrderBy(Function(x) Rnd()).ToList()
+                ' The lot is drawn once. A refill reads it back from the draw: each line keeps the rank of the
+                ' qualifier it holds, and a line without one (the tie-break's "uTB") takes a rank not yet held.
+                Dim Ranks As List(Of String) = Lot.Select(Function(r) SesPreResUnitID(Comp.LastSession(), r)).ToList()
+                Dim Drawn As New List(Of Integer)
+                For SesL = 1 To t
+                    For SesH = 1 To Comp.OssNumHeats(Comp.FirstSemiFinal())
+                        If SesL <= Comp.OssNumLines(Comp.FirstSemiFinal(), SesH) Then Drawn.Add(Ranks.IndexOf(Comp.OssDraw(Comp.FirstSemiFinal(), SesH, SesL)) + 1)
+                    Next SesH
+                Next SesL
+                If Drawn.Any(Function(r) r > 0 AndAlso Ranks(r - 1) <> "") Then
+                    Dim Free As New Queue(Of Integer)(Lot.Except(Drawn))
+                    Lot = Drawn.Select(Function(r) If(r > 0, r, Free.Dequeue())).ToList()
+                Else
+                    Randomize()
+                    Lot = Lot.OrderBy(Function(x) Rnd()).ToList()
+                End If
             End If
             e = 0
             For SesL = 1 To t

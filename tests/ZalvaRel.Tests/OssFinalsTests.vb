@@ -260,6 +260,29 @@ Public Class OssFinalsTests
     End Sub
 
     <Fact>
+    Public Sub SemiFinalsByDraw_ClosingTheTieBreak_KeepsTheDrawnLines_TheWinnerTakesThePlaceholder()
+        Dim f As frm_Start = StartProgram()
+        Try
+            ' Six teams go on to two semi-finals of three lines; Wales and Germany tie for the sixth place.
+            Dim oss As frm_OSS = FirstOpen(f, SemiFinals(False, {3, 3}, {4}), "Test mode")
+            oss.rbtn_SFDraw.PerformClick()
+            PlaySessions(oss)
+            Dim units = Drawn(3, 1).Concat(Drawn(3, 2)).ToArray()
+            Assert.Equal({"u2", "u3", "u4", "u6", "u7", "uTB"}, units.OrderBy(Function(u) u))
+            Dim tb As Panel = ShowTieBreak(oss, 1)
+            SetPositions(tb, "2", "1")
+            CloseGroup(tb)
+            ' Germany (u5) wins the tie-break and takes the placeholder's line; the others stay where they were drawn.
+            Dim expected = units.Select(Function(u) If(u = "uTB", "u5", u)).ToArray()
+            Assert.Equal(expected, Drawn(3, 1).Concat(Drawn(3, 2)))
+            oss = Reopen(f, oss)
+            Assert.Equal(expected, Drawn(3, 1).Concat(Drawn(3, 2)))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LowerFinals_BFinalFromTheSemiFinals_CFinalFromTheSessions()
         Dim f As frm_Start = StartProgram()
         Try
