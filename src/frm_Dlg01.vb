@@ -1,5 +1,5 @@
 ''' <summary>
-''' Tells the user that a newer Version, Release or Fix of GamesPro can be downloaded.
+''' Tells the user that a newer Version, Release or Fix of the program can be downloaded.
 ''' </summary>
 Public Class frm_Dlg01
     Inherits Form
@@ -14,7 +14,7 @@ Public Class frm_Dlg01
         MaximizeBox = False
         MinimizeBox = False
         Dim lbl_Info As New Label With {.Location = New Point(12, 12), .Size = New Size(376, 70)}
-        lbl_Info.Text = "A new " & kind & " of GamesPro is available: " &
+        lbl_Info.Text = "A new " & kind & " is available: " &
                         String.Join(".", release.Select(Function(c) CStr(c))) & vbCrLf & vbCrLf &
                         "You are using " & sp_thisGP_Version & "." & sp_thisGP_Release & "." & sp_thisGP_Fix & "."
         Dim btn_OK As New Button With {.Text = "OK", .DialogResult = DialogResult.OK,

@@ -2,7 +2,7 @@ Partial Public Class frm_Start
     Inherits System.Windows.Forms.Form
 
     Private Sub AboutGamesProToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutGamesProToolStripMenuItem.Click
-        MsgBox("GamesPro" & vbCrLf & "Version " & sp_thisGP_VersionReleaseFix, MsgBoxStyle.Information, "About GamesPro")
+        MsgBox("Version " & sp_thisGP_VersionReleaseFix, MsgBoxStyle.Information, AboutGamesProToolStripMenuItem.Text)
     End Sub
 
     ''' <summary>

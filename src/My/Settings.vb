@@ -53,7 +53,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("gamespro")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("results")>  _
         Public ReadOnly Property FtpUser() As String
             Get
                 Return CType(Me("FtpUser"),String)
@@ -62,7 +62,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("gamespro")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("results")>  _
         Public ReadOnly Property FtpPassword() As String
             Get
                 Return CType(Me("FtpPassword"),String)

@@ -53,7 +53,7 @@ Public Class MainMenuTests
         My.Computer.FileSystem.CopyDirectory(Path.Combine(Application.StartupPath, "FtpStandIn"), root)
         Directory.CreateDirectory(Path.Combine(root, "UploadTest"))
         Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3",
-            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & root & " -u gamespro -P gamespro") With {.UseShellExecute = False, .RedirectStandardError = True})
+            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & root & " -u results -P results") With {.UseShellExecute = False, .RedirectStandardError = True})
         Threading.Thread.Sleep(1500)
         Dim f As frm_Start = Nothing
         Try

@@ -11,7 +11,7 @@ Public Class OssUploadTests
         If Directory.Exists(Root) Then Directory.Delete(Root, True)
         My.Computer.FileSystem.CopyDirectory(Path.Combine(Application.StartupPath, "FtpStandIn"), Root)
         Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3",
-            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & Root & " -u gamespro -P gamespro") With {.UseShellExecute = False, .RedirectStandardError = True})
+            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & Root & " -u results -P results") With {.UseShellExecute = False, .RedirectStandardError = True})
         Threading.Thread.Sleep(1500)
         Return server
     End Function
