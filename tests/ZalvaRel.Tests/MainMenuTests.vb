@@ -49,12 +49,7 @@ Public Class MainMenuTests
     <Fact>
     Public Sub Start_WithFtpStandIn_UploadsTestByte_OffersNewTeamRaces_AndFetchesOfficialLists()
         Dim root As String = Path.Combine(Path.GetTempPath(), "ZalvaRelFtp")
-        If Directory.Exists(root) Then Directory.Delete(root, True)
-        My.Computer.FileSystem.CopyDirectory(Path.Combine(Application.StartupPath, "FtpStandIn"), root)
-        Directory.CreateDirectory(Path.Combine(root, "UploadTest"))
-        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3",
-            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & root & " -u results -P results") With {.UseShellExecute = False, .RedirectStandardError = True})
-        Threading.Thread.Sleep(1500)
+        Dim server As Process = StartStandIn(root)
         Dim f As frm_Start = Nothing
         Try
             Dim msgs = WithDialogs(Sub()
@@ -68,8 +63,7 @@ Public Class MainMenuTests
                 Assert.Equal(File.ReadAllText(Path.Combine(root, "Download", list)), File.ReadAllText(Path.Combine(spRaceListFolder, list)))
             Next
         Finally
-            server.Kill()
-            server.WaitForExit()
+            StopStandIn(server)
             If f IsNot Nothing Then f.Close()
         End Try
         Dim started As Date = Now

@@ -6,21 +6,6 @@ Public Class OssUploadTests
 
     Private Shared ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "ZalvaRelFtpOss")
 
-    ''' <summary>Serves a fresh copy of stubs/ftp in Root as the results server stand-in.</summary>
-    Private Shared Function StartStandIn() As Process
-        If Directory.Exists(Root) Then Directory.Delete(Root, True)
-        My.Computer.FileSystem.CopyDirectory(Path.Combine(Application.StartupPath, "FtpStandIn"), Root)
-        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3",
-            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & Root & " -u results -P results") With {.UseShellExecute = False, .RedirectStandardError = True})
-        Threading.Thread.Sleep(1500)
-        Return server
-    End Function
-
-    Private Shared Sub StopStandIn(server As Process)
-        server.Kill()
-        server.WaitForExit()
-    End Sub
-
     ''' <summary>Starts the program (its start-up workers done), opens the test competition and its score sheets.</summary>
     Private Shared Function OpenScoreSheets(ByRef f As frm_Start) As frm_OSS
         Dim main As frm_Start = Nothing
@@ -76,7 +61,7 @@ Public Class OssUploadTests
 
     <Fact>
     Public Sub Upload_AfterFirstSession_SendsCompInfoAndSummaryResults()
-        Dim server As Process = StartStandIn()
+        Dim server As Process = StartStandIn(Root)
         Dim f As frm_Start = Nothing
         Try
             Dim oss As frm_OSS = OpenScoreSheets(f)
@@ -101,7 +86,7 @@ Public Class OssUploadTests
 
     <Fact>
     Public Sub TestUpload_SendsDetailedResults_ButNotWithoutCountry()
-        Dim server As Process = StartStandIn()
+        Dim server As Process = StartStandIn(Root)
         Dim f As frm_Start = Nothing
         Try
             Dim oss As frm_OSS = OpenScoreSheets(f)
@@ -124,7 +109,7 @@ Public Class OssUploadTests
 
     <Fact>
     Public Sub AutoUpload_ClosedHeat_SendsLastHeatAndDetailedResults()
-        Dim server As Process = StartStandIn()
+        Dim server As Process = StartStandIn(Root)
         Dim f As frm_Start = Nothing
         Try
             Dim oss As frm_OSS = OpenScoreSheets(f)
@@ -146,7 +131,7 @@ Public Class OssUploadTests
 
     <Fact>
     Public Sub AssistLiveStream_SendsLiveStreamFilesAndWideScreenStatus()
-        Dim server As Process = StartStandIn()
+        Dim server As Process = StartStandIn(Root)
         Dim f As frm_Start = Nothing
         Try
             Dim oss As frm_OSS = OpenScoreSheets(f)

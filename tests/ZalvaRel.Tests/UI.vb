@@ -106,4 +106,19 @@ Public Module UI
                              End Function)
     End Sub
 
+    ''' <summary>Serves a fresh copy of stubs/ftp in root as the results server stand-in, as the README starts it.</summary>
+    Public Function StartStandIn(root As String) As Process
+        If Directory.Exists(root) Then Directory.Delete(root, True)
+        My.Computer.FileSystem.CopyDirectory(Path.Combine(Application.StartupPath, "FtpStandIn"), root)
+        Dim server As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3",
+            "-m pyftpdlib -i 127.0.0.1 -p 2121 -w -d " & root & " -u results -P results") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Threading.Thread.Sleep(1500)
+        Return server
+    End Function
+
+    Public Sub StopStandIn(server As Process)
+        server.Kill()
+        server.WaitForExit()
+    End Sub
+
 End Module
