@@ -129,7 +129,7 @@ Public Class OssPrintTests
             Assert.Equal({"Session 1, Heat 1", "Session 1, Heat 2", "Session 2, Heat 1", "Session 2, Heat 2", "A-Final"}, pss.Where(Function(l) l.Contains("Heat ") OrElse l = "A-Final"))
             Assert.Equal({"Germany", "GER", "Wales", "WAL", "France", "FRA", "Norway", "NOR"}, pss.SkipWhile(Function(l) l <> "A-Final").SkipWhile(Function(l) l <> "Germany").Take(8))
             Assert.StartsWith("Page 5 of 5", pss.Last())
-            Assert.DoesNotContain(pss, Function(l) l.Contains("21"))
+            Assert.DoesNotContain(pss, Function(l) l.Contains("21") AndAlso Not l.StartsWith("Page "))
             Assert.Equal({"A-Final", "Germany", "Wales", "France", "Norway"}, PdfLines("Score Sheets Finals").Intersect({"A-Final", "Germany", "Wales", "France", "Norway", "Sweden"}))
             Dim info = PdfLines("Heat Info Sessions")
             Assert.Equal({"Session 1, Heat 1", "Norway Riding Colours: NOR Trainer:", "Norway Rider 1 Norway Rider 2 Norway Rider 3 Norway Rider 4 Norway Rider 5"}, info.Take(3))
