@@ -96,6 +96,8 @@ Public Class FileTests
             msgs = WithDialogs(Sub() f.ExportCompetitionToolStripMenuItem.PerformClick(), handler:=chooseFolder)
             Assert.Contains(msgs, Function(m) m.Contains("already exists"))
             File.Delete(Path.Combine(Comps, TestCompFile))
+            ' Else Mono starts in its last folder (~/.mono/mwf_config), or on its Desktop when that is gone, where Open enters a folder.
+            f.ofd_ImportComp.InitialDirectory = outDir
             msgs = WithDialogs(Sub() f.ImportCompetitionToolStripMenuItem.PerformClick(),
                                handler:=Function(d)
                                             Dim open = AllControls(d).OfType(Of Button).FirstOrDefault(Function(b) b.Text = "Open")
