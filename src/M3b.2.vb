@@ -261,9 +261,8 @@ Partial Public Module M3b
                     Next
                 Next
 
-                ' The heat count here is NumHeats from the Heats block, but the line count is
-                ' OssNumLines. If the Heats form was not saved, the loop uses the reset count.
-                For h = 1 To NumHeats(LastFinal())
+                ' Heat and line counts both come from the OSS block copied above.
+                For h = 1 To OssNumHeats(LastFinal())
                     TBeF(h) = CC(1).TBeF(h)
                     For ln = 1 To OssNumLines(LastFinal(), h)
                         TBeFPos(h, ln) = CC(1).TBeFPos(h, ln)

@@ -159,11 +159,11 @@ Partial Module M3b
             Dim myString As String = Nothing
             Select Case Type
                 Case "Ind"
-                    Return "Riders"
+                    myString = "Riders"
                 Case "Pair"
-                    Return "Pairs"
+                    myString = "Pairs"
                 Case "Team"
-                    Return "Teams"
+                    myString = "Teams"
                 Case Else
                     If tpAutoTest Then MsgBox("Internal Error in Comp.DisplayTypePlural, " &
                                             "Invalid CompType = " & Type)
@@ -176,11 +176,11 @@ Partial Module M3b
             Dim myString As String = Nothing
             Select Case Type
                 Case "Ind"
-                    Return "Individual"
+                    myString = "Individual"
                 Case "Pair"
-                    Return "Pair"
+                    myString = "Pair"
                 Case "Team"
-                    Return "Team"
+                    myString = "Team"
                 Case Else
                     If tpAutoTest Then MsgBox("Internal Error in Comp.DisplayTypeAsText, " &
                                             "Invalid CompType = " & Type)

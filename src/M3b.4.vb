@@ -167,10 +167,10 @@ Partial Public Module M3b
             Next
 
             ' Finals are compared only when there are exactly two, using the two keys after the
-            ' last session. With 4 sessions those keys are "5" and "6". Semi-finals are never
-            ' compared, and sessions are never compared with finals.
+            ' sessions and semi-finals. With 4 sessions and 1 semi-final those keys are "6" and
+            ' "7". Semi-finals are never compared, and sessions are never compared with finals.
             If _numFinals = 2 Then
-                If _numRaces.Item(_numSessions + 1) <> _numRaces.Item(_numSessions + 2) Then
+                If _numRaces.Item(_numSessions + _numSemiFinals + 1) <> _numRaces.Item(_numSessions + _numSemiFinals + 2) Then
                     myPassed = False
                 End If
             End If

@@ -327,7 +327,8 @@ Partial Public Module M3b
             ' Session of the second final, one after the first. With 5 sessions in total and
             ' NumTrials = 2 this is session 5.
             Fs = Comp.TotNumSessions - Comp.NumTrials + 2
-            started = New Boolean(Comp.OssNumHeats(Fs)) {}
+            ' Sized for the larger heat count, as each branch below loops over its own count.
+            started = New Boolean(Math.Max(NumHeats(Fs), Comp.OssNumHeats(Fs))) {}
             If Not Comp.TotalsOnly Then
                   For FsH = 1 To NumHeats(Fs)
                      For FsR = 1 To NumRaces(Fs, FsH)

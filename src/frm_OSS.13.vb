@@ -258,7 +258,7 @@ Partial Public Class frm_OSS
                         If Comp.hasGT(S - 1) Then
                             CumFin = Text2Double(Comp.OssGT(S - 1, SH, SL))
                         Else
-                            CumFin = CDbl(Comp.OssTotal(S - 1, SH, SL))
+                            CumFin = Text2Double(Comp.OssTotal(S - 1, SH, SL))
                         End If
                         CFfound = True
                     End If

@@ -448,9 +448,8 @@ Partial Public Class frm_OSS
         Next hn
         If Comp.isEF(cS) Then
             If Comp.TBeF(cH) Then
-                ' StrDup throws on a negative count, so the longest unit name must be at least 2
-                ' characters long.
-                Line = StrDup(LongestUnitName - 2, " "c)
+                ' Names shorter than 2 characters give no indent.
+                Line = StrDup(Math.Max(0, LongestUnitName - 2), " "c)
                 For R = 1 To Comp.OsxNumRaces(cS, cH)
                     If R < 10 Then
                         ' Each race pair is printed 5 plus 6 characters wide, so every header cell
@@ -458,14 +457,14 @@ Partial Public Class frm_OSS
                         ' characters.
                         Line = Line & "           " 'RE=11'
                     Else
-                        Line = Line & "         "
+                        Line = Line & "           "
                     End If
                 Next
                 Line = Line & "                              TB   TB"
                 File1.WriteLine(Line)
             End If
         End If
-        Line = StrDup(LongestUnitName - 2, " "c)
+        Line = StrDup(Math.Max(0, LongestUnitName - 2), " "c)
         For R = 1 To Comp.OsxNumRaces(cS, cH)
             If R < 10 Then
                 Line = Line & "   R" & R & "    S" & R

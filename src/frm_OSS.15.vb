@@ -281,6 +281,7 @@ Partial Public Class frm_OSS
 
             For TBGroup = 1 To TBGroupMaxf1
                 lbl_TBG_Statusf1(TBGroup) = lbl_TBG_Status(1, TBGroup)
+                lbl_TBG_Titlef1(TBGroup) = lbl_TBG_Title(1, TBGroup)
                 For xTPI = 1 To TB_ComboBoxDDIDMaxf1
                     cbox_TB_Posf1(TBGroup, xTPI) = cbox_TB_Pos(1, TBGroup, xTPI)
                     lbl_TB_Namef1(TBGroup, xTPI) = lbl_TB_Name(1, TBGroup, xTPI)
@@ -309,6 +310,7 @@ Partial Public Class frm_OSS
 
             For TBGroup = 1 To TBGroupMaxf1
                 lbl_TBG_Status(1, TBGroup) = lbl_TBG_Statusf1(TBGroup)
+                lbl_TBG_Title(1, TBGroup) = lbl_TBG_Titlef1(TBGroup)
                 For xTPI = 1 To TB_ComboBoxDDIDMaxf1
                     cbox_TB_Pos(1, TBGroup, xTPI) = cbox_TB_Posf1(TBGroup, xTPI)
                     lbl_TB_Name(1, TBGroup, xTPI) = lbl_TB_Namef1(TBGroup, xTPI)

@@ -73,6 +73,8 @@ Partial Class frm_OSS
                         Next
                         If Found Then Exit For
                     Next
+                    ' A unit not drawn in this session has no places to count here.
+                    If Not Found Then Continue For
 
                     For xRun = 1 To M3b.Comp.OsxNumRaces(Heat, HeatNum)
                         raceDis = CSng(M3b.Comp.OssRRE(Heat, HeatNum, xRun, PlsLine))

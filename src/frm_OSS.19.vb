@@ -413,9 +413,9 @@ SkipSection1:
 
 
         'Fix Positions
-        ReDim tmpTBeFPos(10)
-        ReDim tmpTBeFGroup(10)
-        ReDim tmpTBeFStartPos(10)
+        ReDim tmpTBeFPos(Comp.OssNumLines(cS, cH))
+        ReDim tmpTBeFGroup(Comp.OssNumLines(cS, cH))
+        ReDim tmpTBeFStartPos(Comp.OssNumLines(cS, cH))
 
 
         For i = 1 To Comp.OssNumLines(cS, cH)

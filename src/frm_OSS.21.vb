@@ -413,8 +413,9 @@ Partial Public Class frm_OSS
                         ' This is the angle in degrees for the slanted B-final note, with the text
                         ' width Cx as its run and Bx as its drop. Example: 4 lines, IncLine 19 and
                         ' one line per entry give Bx = 4*19 - 38 = 38. With Cx = 200 that is
-                        ' asin(0.19), about 10.95 degrees, which CInt makes 11.
-                        Dx = CInt(Math.Asin(Bx / Cx) / (Math.PI / 180))
+                        ' asin(0.19), about 10.95 degrees, which CInt makes 11. A drop beyond the
+                        ' width gives the steepest slant, 90 degrees.
+                        Dx = CInt(Math.Asin(Math.Min(1, Bx / Cx)) / (Math.PI / 180))
 
 
                         ' This rotates about the text start, draws, then rotates back by the same
@@ -545,19 +546,19 @@ Partial Public Class frm_OSS
 
                                     ' The test label is the text before the first space of the
                                     ' nationality plus Flag, drawn in grey to the right of the
-                                    ' name. InStr is 1-based, hence the -1.
-                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), 1), " ") - 1) & " Flag"
+                                    ' name; a one-word nationality is taken whole.
+                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Split(" "c)(0) & " Flag"
                                 End If
 
                             End If
 
                             If DoubleFlag = True Then
                                 If String.IsNullOrEmpty(Comp.Nationality(SesPreResUnitID(MO, TPI), 1)) = False And String.IsNullOrEmpty(Comp.Nationality(SesPreResUnitID(MO, TPI), 2)) = False Then
-                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), 1), " ") - 1) & " " & Comp.Nationality(SesPreResUnitID(MO, TPI), 2).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), 2), " ") - 1) & " Flag"
+                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Split(" "c)(0) & " " & Comp.Nationality(SesPreResUnitID(MO, TPI), 2).Split(" "c)(0) & " Flag"
                                 ElseIf String.IsNullOrEmpty(Comp.Nationality(SesPreResUnitID(MO, TPI), 1)) = False Then
-                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), 1), " ") - 1) & " Flag"
+                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 1).Split(" "c)(0) & " Flag"
                                 ElseIf String.IsNullOrEmpty(Comp.Nationality(SesPreResUnitID(MO, TPI), 2)) = False Then
-                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 2).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), 2), " ") - 1) & " Flag"
+                                    defname = Comp.Nationality(SesPreResUnitID(MO, TPI), 2).Split(" "c)(0) & " Flag"
                                 End If
 
                             End If
@@ -630,7 +631,7 @@ Partial Public Class frm_OSS
                             If useNationalFlags = True Then
                                 If String.IsNullOrEmpty(Comp.Nationality(SesPreResUnitID(MO, TPI), index)) = False Then
 
-                                    riderFlagName = Comp.Nationality(SesPreResUnitID(MO, TPI), index).Substring(0, InStr(Comp.Nationality(SesPreResUnitID(MO, TPI), index), " ") - 1) & " Flag"
+                                    riderFlagName = Comp.Nationality(SesPreResUnitID(MO, TPI), index).Split(" "c)(0) & " Flag"
 
                                     garray(MO, normalC).DrawString(ValPrtTxt(riderFlagName), fonttextY, XBrushes.DarkGray, NameposX2 + 130, YPos, XStringFormats.TopLeft)
 

@@ -32,7 +32,7 @@ Partial Public Class frm_OSS
     TempInteger = Math.Truncate(Temp)
     ' Mid from character 2 drops the leading "0": 7.48 rounds to 7.5, leaving 0.5 and returning
     ' ".5". A whole number leaves "0", which returns "".
-    Return Mid(Temp - TempInteger, 2)
+    Return Mid(Math.Round(Temp - TempInteger, 1), 2)
   End Function
   Private Sub lbl_PrintSession1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbl_PrintSession1.Click
     PreviewSessionResults(1) 'Preview session results

@@ -38,6 +38,7 @@ Partial Public Class frm_OSS
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Exit Sub
         End Try
         i = New FileInfo(spFullPrintName)
         ' The file is deleted first because ExcelPackage opens an existing file and would add the

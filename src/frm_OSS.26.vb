@@ -129,11 +129,10 @@ Partial Public Class frm_OSS
         If CountryCompHasBeenValidated Then
             UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, Pdf2Add, StatusLog)
         Else
-            FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
+            Pdf2Add = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
         End If
 
-        ' Pdf2Add still False counts as success. FtpUpload is not given Pdf2Add, so after that
-        ' branch it stays False and the competition is marked validated.
+        ' Pdf2Add still False counts as success, on either path.
         If Pdf2Add = False Then
             CountryCompHasBeenValidated = True
 
@@ -503,7 +502,7 @@ Partial Public Class frm_OSS
         If CountryCompHasBeenValidated Then
             UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, Pdf2Add, StatusLog)
         Else
-            FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
+            Pdf2Add = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
         End If
 
         ' The first report succeeding is what switches later uploads to the validated path.

@@ -379,10 +379,9 @@ Partial Public Class frm_OSS
         If CountryCompHasBeenValidated Then
             UpdateDetailedResults(GP_Country, Comp.ID, pdfFile, pdfName, WebUpdateRequired, localPathInfo)
         Else
-            FtpUpload(False, 1, GP_Country, Comp.ID, FtpCompInfo, pdfFile, lPath, pdfName)
+            WebUpdateRequired = Not FtpUpload(False, 1, GP_Country, Comp.ID, FtpCompInfo, pdfFile, lPath, pdfName)
         End If
-        ' On the FtpUpload path WebUpdateRequired is never passed on, so it stays False and the
-        ' flag is set after that first upload.
+        ' The flag is set after the first upload that succeeds.
         If WebUpdateRequired = False Then
             CountryCompHasBeenValidated = True
         Else

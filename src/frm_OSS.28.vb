@@ -654,6 +654,9 @@ Partial Public Class frm_OSS
         End If
         If HideSums Then
             DoHideSums()
+        ElseIf CurrentlyDisplayedSession > 0 Then
+            ' Reloading the heat shows its sum boxes again.
+            LoadHeat(CurrentlyDisplayedSession, CurrentlyDisplayedHeat)
         End If
     End Sub
 

@@ -317,7 +317,8 @@ Partial Public Class frm_OSS
 
 
 		WID = X5
-		For HLP = 1 To PreparedOSSRaces
+		' One total box a line, made in the first race column; LoadHeat moves it into place.
+		For HLP = 1 To 1
 			XCL = X2 + X3 + X4 + (HLP * (X7 + X8)) - X7 - X8
 			For SLN = 1 To PreparedOSSLines
 				YCL = Y1 + Y2 + Y3 + Y4 + SLN * Y5 - Y5

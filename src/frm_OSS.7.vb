@@ -234,6 +234,7 @@ Partial Public Class frm_OSS
         e.Graphics.TranslateTransform(X, Y, Drawing2D.MatrixOrder.Append)
         ' Position comes entirely from the transform, so the string is drawn at the origin.
         e.Graphics.DrawString(ValPrtTxt(RaceName), fnt_Race, Colour, 0, 0)
+        fnt_Race.Dispose()
     End Sub
 
     Private Sub WriteDoNotUseWithAngle(ByVal e As System.Windows.Forms.PaintEventArgs, ByVal X As Integer, ByVal Y As Integer, ByVal xyAngle As Single, ByVal Colour As Brush, ByVal RaceName As String)
@@ -280,9 +281,9 @@ Partial Public Class frm_OSS
         Comp.OssRRE(S, H, CountL, CountR) = tbox_RRE(CountL, CountR).Text
         'Registrate that ther has been user entry. If so execute a total sum of all the entryboxes for this pilot in the heat
         'First clear all the position entrys, becose user is not selecting to update top 10
-        For CountR = 1 To Comp.OssNumLines(S, H)
-            Comp.OssPos(S, H, CountR) = ""
-            tbox_Pos(CountR).Text = ""
+        For pL As Integer = 1 To Comp.OssNumLines(S, H)
+            Comp.OssPos(S, H, pL) = ""
+            tbox_Pos(pL).Text = ""
         Next
         'End of clearing all the position entrys
         'Sum up all the boxes belonging to the specified pilot for the specified heat and update the textbox in order to show the sum.

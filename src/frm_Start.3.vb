@@ -70,7 +70,9 @@ Partial Public Class frm_Start
                         sFileCompLocation = Mid(temp(pLabelLines(1)), pLabels(1).Length + 1)
                         sCompFileDateType = Mid(temp(pLabelLines(2)), pLabels(2).Length + 1)
                     Case Else
+                        ' The file is left as it is: no values were read from it.
                         MsgBox("Error! Unknown file format (Sub VerifyCompFileNames)")
+                        Continue For
                 End Select
 
                 'Test invalid Competition name, Place and/or Date

@@ -14,6 +14,7 @@ Partial Public Class frm_Start
     ''' </summary>
     Public Sub UpdateMainMenuItems9()
         F0.tsmi_M1.Enabled = False
+        F0.tsmi_M1_Export.Enabled = False
         F0.M2.Enabled = False
         F0.M3.Enabled = False
         F0.M4.Enabled = False

@@ -319,16 +319,16 @@ Partial Public Class frm_Start
             Dim stExistingRacesArray() As String = File.ReadAllLines(sp_ImportPathFileNameTeamRaces)
             Dim al_NewRacelist As New ArrayList
             Dim bo_EquipmentAlreadyExists As Boolean = False
-            ' Matching is exact, case-sensitive string equality. A new race is added once for
-            ' every existing line it equals.
+            ' Matching is exact, case-sensitive string equality. A race is new when no existing
+            ' line equals it.
             For Each stNewRace As String In stNewRacesArray
                 bo_EquipmentAlreadyExists = False
                 For Each stExistingRace As String In stExistingRacesArray
                     If stNewRace = stExistingRace Then
                         bo_EquipmentAlreadyExists = True
-                        al_NewRacelist.Add(stNewRace)
                     End If
                 Next
+                If Not bo_EquipmentAlreadyExists Then al_NewRacelist.Add(stNewRace)
             Next
             Dim st_MsgTitle As String = "Official Racelists has been updated"
             Dim st_MaskedNameString1 As String = ""
@@ -339,7 +339,7 @@ Partial Public Class frm_Start
             Next
             st_MsgText = ("Do you want to add theese races to your official international races?")
             ' Button2 is the default, so pressing Enter answers No.
-            Dim UpdateResultForMasking As DialogResult = MessageBox.Show(st_MaskedNameString1, _
+            Dim UpdateResultForMasking As DialogResult = MessageBox.Show(st_MaskedNameString1 & vbCrLf & st_MsgText, _
                                         st_MsgTitle, MessageBoxButtons.YesNo, _
                                         MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
             If UpdateResultForMasking = System.Windows.Forms.DialogResult.Yes Then

@@ -100,10 +100,17 @@ Public Class OssPrintTests
     Public Sub PreviewLabel_InAutoTest_PrintsThePartAlone()
         Dim f As frm_Start = StartProgram()
         Try
-            Dim oss As frm_OSS = ScoredSheets(f, 3)
+            ' Norway's total has a fraction, which is printed to one decimal.
+            Dim oss As frm_OSS = ScoredSheets(f, 3, Sub()
+                                                       For h As Integer = 1 To 2
+                                                           For l As Integer = 1 To 4
+                                                               If Comp.OssUnitName(2, h, l) = "Norway" Then Comp.OssTotal(2, h, l) = "13.3"
+                                                           Next
+                                                       Next
+                                                   End Sub)
             tpAutoTest = True
             Assert.Empty(WithDialogs(Sub() Click(oss.lbl_PrintSession2)))
-            Assert.Contains("4) Norway 13 17 30", PdfLines("Results Session 2"))
+            Assert.Contains("4) Norway 13.3 17 30", PdfLines("Results Session 2"))
             Assert.False(IO.File.Exists(spFullPrintFolderName & "Summary Results.pdf"))
         Finally
             tpAutoTest = False

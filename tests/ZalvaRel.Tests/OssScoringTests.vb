@@ -506,6 +506,13 @@ Public Class OssScoringTests
                 GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(l, {EventArgs.Empty})
                 Assert.True(oss.pnl_FormCtrl.Visible)
             Next
+            ' Hide/Show Race Sums hides the sum boxes of the races, and a second click shows them again.
+            Dim shown = Function() AllControls(oss.pnl_FormDataInfo).Count(Function(t) t.Visible)
+            Dim all As Integer = shown()
+            oss.btn_ToggleSums.PerformClick()
+            Assert.Equal(all - 5 * 4, shown())
+            oss.btn_ToggleSums.PerformClick()
+            Assert.Equal(all, shown())
             TypeKeys(Box(oss, "1.1"), "3")
             oss.btn_Close.PerformClick()
             Pump()

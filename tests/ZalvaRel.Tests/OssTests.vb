@@ -38,6 +38,8 @@ Public Class OssTests
             ' Each line shows its team on the left and on the right; every race, total and position box is empty.
             Assert.Equal(Heat1Teams.SelectMany(Function(t) {t, t}), ShownTexts(oss))
             Assert.True(AllControls(oss).OfType(Of NumbersOnlyTextBox).Count(Function(t) t.Visible AndAlso t.Text = "") >= 5 * 4)
+            ' A line has one total box (for Totals Only) and one PP box, whatever the number of races.
+            Assert.Equal(2, AllControls(oss.pnl_FormDataInfo).OfType(Of NumbersOnlyTextBox).Count(Function(t) t.Name = "1"))
             Assert.Equal({"Sack Race", "Hurdle Race", "Mug Race", "Pyramid Race", "Bending"},
                          Enumerable.Range(1, Comp.OsxNumRaces(1, 1)).Select(Function(r) Comp.OsxRaces(1, 1, r)))
             ' The third identification of the lines shows their hat colours.

@@ -160,6 +160,7 @@ Public Class OssUploadTests
     Public Sub StandInStopped_ScoreSheetsGoOn_AndSaySoWhereTheCallersDo()
         If Directory.Exists(Root) Then Directory.Delete(Root, True)
         Dim f As frm_Start = Nothing
+        Dim server As Process = Nothing
         Try
             Dim oss As frm_OSS = OpenScoreSheets(f)
             Assert.Empty(SwitchOn(oss, "Test mode", "Upload the current heat", "Assist live stream").Skip(1))
@@ -173,7 +174,12 @@ Public Class OssUploadTests
             Dim msgs = Click(oss, oss.btn_Upload)
             Assert.Contains(msgs, Function(m) m.Contains("The upload to the results server failed: "))
             Assert.False(Directory.Exists(Path.Combine(Root, "Results")))
+            ' The failed uploads did not count as the competition's first: with the server back, its info goes up too.
+            server = StartStandIn(Root)
+            Click(oss, oss.btn_TestUpload)
+            Assert.NotNull(Uploaded("CompInfo.txt"))
         Finally
+            If server IsNot Nothing Then StopStandIn(server)
             If f IsNot Nothing Then f.Close()
         End Try
     End Sub

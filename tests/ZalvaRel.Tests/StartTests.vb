@@ -12,6 +12,9 @@ Public Class StartTests
         Directory.CreateDirectory(comps)
         File.WriteAllLines(Path.Combine(comps, "Comp20260101000000000~~Oslo~20260101.dat"),
                            {"45", "", "", "", "0", "Spring Cup", "Oslo", "1 Jan 2026"})
+        ' A file of a format the program doesn't know is left as it is.
+        Dim unknown As String = Path.Combine(comps, "Comp20260102000000000~~Bergen~20260102.dat")
+        File.WriteAllLines(unknown, {"39", "", "", "", "0", "Autumn Cup", "Bergen", "2 Jan 2026"})
         Dim f As frm_Start = Nothing
         Dim msgs = WithDialogs(Sub()
                                    f = New frm_Start
@@ -25,6 +28,8 @@ Public Class StartTests
             Assert.NotNull(f.BackgroundImage)
             Assert.Contains(msgs, Function(m) m.Contains("invalid name"))
             Assert.True(File.Exists(Path.Combine(comps, "Comp20260101000000000~Spring Cup~Oslo~20260101.dat")))
+            Assert.Contains(msgs, Function(m) m.Contains("Unknown file format"))
+            Assert.True(File.Exists(unknown))
         Finally
             f.Close()
         End Try
