@@ -433,7 +433,7 @@ Partial Public Class frm_OSS
     ''' fixed order: TotalsOnly, PosMode, OSSCountBack, OSSAutoUploadMode, AssistLiveStream,
     ''' OSSTestMode. The dialog writes its result back into the same field.
     ''' </summary>
-    Private Sub ConfigureOssSwitches(ByVal parm2 As Boolean, ByVal parm3 As Boolean)
+    Private Sub ConfigureOssSwitches(ByVal chboxInitialize As Boolean, ByVal firstTime As Boolean)
         Dim A() As String
         Dim B() As String
         Dim Frm1 As New frm_OSSswitches
@@ -454,36 +454,36 @@ Partial Public Class frm_OSS
         End With
 
         ' Only switches that changed call their setter. The ExecuteCode flag is raised first
-        ' because each setter returns immediately without it. parm2 and parm3 pass through as
-        ' chboxInitialize and firstTime.
+        ' because each setter returns immediately without it. chboxInitialize and firstTime pass
+        ' through to the setter unchanged.
         If A(0) <> B(0) Then
             chbox_TotalsOnly_ExecuteCode = True
-            chbox_TotalsOnly_Set(B(0), parm2, parm3)
+            chbox_TotalsOnly_Set(B(0), chboxInitialize, firstTime)
         End If
 
         If A(1) <> B(1) Then
             chbox_PosMode_ExecuteCode = True
-            chbox_PosMode_Set(B(1), parm2, parm3)
+            chbox_PosMode_Set(B(1), chboxInitialize, firstTime)
         End If
 
         If A(2) <> B(2) Then
             chbox_CountBack_ExecuteCode = True
-            chbox_CountBack_Set(B(2), parm2, parm3)
+            chbox_CountBack_Set(B(2), chboxInitialize, firstTime)
         End If
 
         If A(3) <> B(3) Then
             chbox_AutoUploadCurHeat_ExecuteCode = True
-            chbox_AutoUploadCurHeat_Set(B(3), parm2, parm3)
+            chbox_AutoUploadCurHeat_Set(B(3), chboxInitialize, firstTime)
         End If
 
         If A(4) <> B(4) Then
             chbox_AssistLiveStream_ExecuteCode = True
-            chbox_AssistLiveStream_Set(B(4), parm2, parm3)
+            chbox_AssistLiveStream_Set(B(4), chboxInitialize, firstTime)
         End If
 
         If A(5) <> B(5) Then
             chbox_OSSTestMode_ExecuteCode = True
-            chbox_OSSTestMode_Set(B(5), parm2, parm3)
+            chbox_OSSTestMode_Set(B(5), chboxInitialize, firstTime)
         End If
 
         Frm1.Dispose()
