@@ -22,7 +22,7 @@ Partial Public Class frm_OSS
 
         Dim V As Integer, S1 As Integer, I As Integer, HC As Integer, HC2 As Integer, w1 As Integer
         Dim TBeFMax As Integer
-        Dim maxval As Integer, msg As Integer
+        Dim maxval As Integer, OpenRace As Integer
 
         ' These must be set before the status Select below. The Active branch reads
         ' CurrentlyDisplayedSession and CurrentlyDisplayedHeat instead of S and H.
@@ -510,21 +510,21 @@ Partial Public Class frm_OSS
                         ' Races before the open race are closed and those after it are not opened
                         ' yet. For example, open race 2 of 4 gives 1 closed, 2 open and 3-4 not
                         ' opened. A result of 0 leaves all race columns as set above.
-                        msg = OpenRaceNum2(S, H)
-                        If msg > 0 Then
-                            For S1 = 1 To msg - 1
+                        OpenRace = OpenRaceNum2(S, H)
+                        If OpenRace > 0 Then
+                            For S1 = 1 To OpenRace - 1
                                 SetRaceColumnClose(S, H, S1, False)
                             Next
-                            SetRaceColumnOpen(S, H, msg)
-                            For S1 = msg + 1 To Comp.OsxNumRaces(S, H)
+                            SetRaceColumnOpen(S, H, OpenRace)
+                            For S1 = OpenRace + 1 To Comp.OsxNumRaces(S, H)
                                 SetRaceColumnNotOpenedYet(S, H, S1, False)
                             Next
                         End If
                     Else
-                        msg = OpenRaceNum2(S, H)
+                        OpenRace = OpenRaceNum2(S, H)
                         ' In totals-only mode, 0 means there is nothing to enter, so the totals
                         ' are locked and their close button hidden.
-                        If msg = 0 Then
+                        If OpenRace = 0 Then
                             For I = 1 To Comp.OSSNumLines(CurrentlyDisplayedSession, CurrentlyDisplayedHeat)
                                 tbox_TRRE(I).ReadOnly = True
                                 tbox_TRRE(I).TabStop = False
