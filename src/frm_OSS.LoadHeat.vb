@@ -231,7 +231,7 @@ Partial Public Class frm_OSS
                         ' same group. For example, group "2" held by three lines gives "", "1",
                         ' "2", "3".
                         cbox_TBeF(HC).Items.Clear()
-                        cbox_TBeF(HC).Items.Add("".ToString)
+                        cbox_TBeF(HC).Items.Add("")
                         For S1 = 1 To Comp.OSSNumLines(S, H)
                             ' Lines are grouped by equal text, not by numeric value.
                             If Comp.TBeFGroup(H, HC) = Comp.TBeFGroup(H, S1) Then
