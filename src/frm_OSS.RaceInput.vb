@@ -244,7 +244,6 @@ Partial Public Class frm_OSS
 
     Private Sub FindAngledRaceNameStartPoint()
         'used by the pnl_OSS_Paint Sub
-        Dim x As Exception
         Try
             ' The start point is the right edge of the first team name box plus X4 and the indent,
             ' and it sits RaceNamesIndentY above that box's top. If the box array or its first
@@ -252,7 +251,6 @@ Partial Public Class frm_OSS
             RaceNamesX = tbox_TeamID1(1).Location.X + tbox_TeamID1(1).Width + X4 + RaceNamesIndentX
             RaceNamesY = tbox_TeamID1(1).Location.Y - RaceNamesIndentY
         Catch ex As Exception
-            x = ex
             RaceNamesX = 0
             RaceNamesY = 0
         End Try
