@@ -306,7 +306,7 @@ Partial Public Class frm_OSS
                     line = tr.ReadLine()
                 Finally
                     If tr IsNot Nothing Then
-                        DirectCast(tr, IDisposable).Dispose()
+                        tr.Dispose()
                     End If
 
                 End Try
