@@ -165,10 +165,10 @@ Partial Public Class frm_OSS
                 If j = 0 Then
                     Select Case TB0Type
                         Case "Session", "Seeding"
-                            MsgBox("No TB0 groups found for " & TB0Type & " (S" & cS & ").", 64, "No TB0 groups found for " & TB0Type & " (S" & cS & ")")
+                            MsgBox("No TB0 groups found for " & TB0Type & " (S" & cS & ").", MsgBoxStyle.Information, "No TB0 groups found for " & TB0Type & " (S" & cS & ")")
                             Exit Sub
                         Case "Heat"
-                            MsgBox("No TB0 groups found for " & TB0Type & " (S" & cS & ",H" & cH & ").", 64, "No TB0 groups found for a Sorted " & TB0Type & " (S" & cS & " H" & cH & ")")
+                            MsgBox("No TB0 groups found for " & TB0Type & " (S" & cS & ",H" & cH & ").", MsgBoxStyle.Information, "No TB0 groups found for a Sorted " & TB0Type & " (S" & cS & " H" & cH & ")")
                             Exit Sub
                     End Select
 
@@ -524,20 +524,20 @@ Partial Public Class frm_OSS
                 If M12.tpAutoTest Then
                     Select Case TB0Type
                         Case "Session"
-                            MsgBox("The summary results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", 0, "Automatic Count Back Resolving for Session (S" & cS & ")")
+                            MsgBox("The summary results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", MsgBoxStyle.OkOnly, "Automatic Count Back Resolving for Session (S" & cS & ")")
                             If Not AllResolved Then
-                                MsgBox("The summary results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", 0, "Automatic Count Back Failed for Session (S" & cS & ")")
+                                MsgBox("The summary results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", MsgBoxStyle.OkOnly, "Automatic Count Back Failed for Session (S" & cS & ")")
                             End If
                         Case "Seeding"
-                            MsgBox("The sorted results for this session used for determining the sequence and population for the next session contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", 0, "Automatic Count Back Resolving for Seeding (S" & cS & ")")
+                            MsgBox("The sorted results for this session used for determining the sequence and population for the next session contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", MsgBoxStyle.OkOnly, "Automatic Count Back Resolving for Seeding (S" & cS & ")")
                             If Not AllResolved Then
-                                MsgBox("The sorted results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", 0, "Automatic Count Back Failed for Seeding (S" & cS & ")")
+                                MsgBox("The sorted results for this session contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", MsgBoxStyle.OkOnly, "Automatic Count Back Failed for Seeding (S" & cS & ")")
                             End If
 
                         Case "Heat"
-                            MsgBox("The sorted results for this heat contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", 0, "Automatic Count Back Resolving for a Sorted Heat (S" & cS & " H" & cH & ")")
+                            MsgBox("The sorted results for this heat contained some participants that had the same points." & vbCrLf & vbCrLf & "This has been resolved using Count Back.", MsgBoxStyle.OkOnly, "Automatic Count Back Resolving for a Sorted Heat (S" & cS & " H" & cH & ")")
                             If Not AllResolved Then
-                                MsgBox("The sorted results for this heat contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", 0, "Automatic Count Back Failed for a Sorted Heat (S" & cS & " H" & cH & ")")
+                                MsgBox("The sorted results for this heat contained some participants that had the same points." & vbCrLf & vbCrLf & "Count Back was not able to resolve all issues." & vbCrLf & vbCrLf & "Failed issues was resolved using a random draw.", MsgBoxStyle.OkOnly, "Automatic Count Back Failed for a Sorted Heat (S" & cS & " H" & cH & ")")
                             End If
                     End Select
 
