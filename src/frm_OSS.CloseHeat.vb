@@ -299,8 +299,7 @@ Partial Public Class frm_OSS
         ReDim SesSeedingPoints(Comp.OssNumTPI(S))
         ' SesPreResCreated only ever rises to the highest session processed.
         If Comp.SesPreResCreated < S Then
-            Dim temp As Integer = S
-            Comp.SesPreResCreated = temp
+            Comp.SesPreResCreated = S
         End If
         ' An EF with CFtoFinals is handled by the final branch below instead.
         If (Comp.isSession(S) Or Comp.isSemiFinal(S)) And Not (Comp.isEF(S) And Comp.CFtoFinals) Then
