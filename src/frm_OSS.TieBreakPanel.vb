@@ -413,7 +413,7 @@ Partial Public Class frm_OSS
                 AddHandler cbox_TB_Pos(xPanel, TBGroup, TBMembers).LostFocus, AddressOf Handler_cbox_TieBreakPosition_LostFocus
                 ' The items are a blank and then 1..n. For a group of 3 they are "", 1, 2 and 3,
                 ' and MaxDropDownItems of 4 shows them all.
-                cbox_TB_Pos(xPanel, TBGroup, TBMembers).Items.Add("".ToString())
+                cbox_TB_Pos(xPanel, TBGroup, TBMembers).Items.Add("")
                 For COMBTPI = 1 To TB_NumTPIinGroups(xPanel, TBGroup)
                     cbox_TB_Pos(xPanel, TBGroup, TBMembers).Items.Add(COMBTPI.ToString())
                 Next COMBTPI
@@ -534,7 +534,7 @@ Partial Public Class frm_OSS
         xTPI = 0
         TpiFound = False
 
-        For J = 1 To CInt(OrgUnsortedNames.GetUpperBound(2))
+        For J = 1 To OrgUnsortedNames.GetUpperBound(2)
             If TpiName = OrgUnsortedNames(xPanel, TBgroup, J) Then
                 xTPI = J
                 TpiFound = True
