@@ -455,7 +455,7 @@ Partial Public Class frm_OSS
             btn_TieBreakOK2(xPanel, TBGroup) = New Button()
             btn_TieBreakOK2(xPanel, TBGroup).Location = New System.Drawing.Point(10, 10) 'The location will be changed
             btn_TieBreakOK2(xPanel, TBGroup).AutoSize = True
-            btn_TieBreakOK2(xPanel, TBGroup).Text = System.Text.RegularExpressions.Regex.Unescape("Close this TB group")
+            btn_TieBreakOK2(xPanel, TBGroup).Text = "Close this TB group"
             If tpAutoTest = True Then
                 btn_TieBreakOK2(xPanel, TBGroup).Text = btn_TieBreakOK2(xPanel, TBGroup).Text & " " & CStr(TBGroup)
             End If
