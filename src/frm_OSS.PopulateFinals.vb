@@ -15,9 +15,9 @@ Partial Public Class frm_OSS
         Dim EndSemi As Integer
         Dim LastSemi As Integer
         Dim LastTPINum As Integer
-        Dim M3d As Integer
+        Dim TpiNum As Integer
         Dim n As Integer
-        Dim OsX As Integer
+        Dim TBGroup As Integer
         Dim PreResFT As Integer
         Dim Q As Integer
         Dim SemiStartCol As Integer
@@ -88,15 +88,15 @@ Partial Public Class frm_OSS
         'Now finals have been TBD'
         'Now it is time to Change TpiInFinal to TB's, where it is the TB unitID. Only Update once.'
         If TB_Exists(LastSemi) Then
-            For M3d = 1 To TpiInFinal.Length - 1
-                For OsX = 1 To TB_NumGroups(LastSemi)
-                    For Q = 1 To TB_NumTPIinGroups(LastSemi, OsX)
-                        If TpiInFinal(M3d) = TB_UnitID(LastSemi, OsX, Q) Then
+            For TpiNum = 1 To TpiInFinal.Length - 1
+                For TBGroup = 1 To TB_NumGroups(LastSemi)
+                    For Q = 1 To TB_NumTPIinGroups(LastSemi, TBGroup)
+                        If TpiInFinal(TpiNum) = TB_UnitID(LastSemi, TBGroup, Q) Then
                             'The check with Not TB_Processed is there because TBs can be run twice'
-                            If Not TB_Processed(LastSemi, OsX) Then
+                            If Not TB_Processed(LastSemi, TBGroup) Then
                                 ' Any team still in an unresolved tie-break group goes into the
                                 ' draw as "uTB" in place of its unit ID.
-                                TpiInFinal(M3d) = "uTB"
+                                TpiInFinal(TpiNum) = "uTB"
                             End If
                         End If
                     Next
