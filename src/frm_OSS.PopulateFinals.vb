@@ -139,13 +139,13 @@ Partial Public Class frm_OSS
         Dim LastTB_NumTPIinGroups As Integer
         Dim LaneXXXCount As Integer
         Dim LastSession As Integer
-        Dim OneFinal As Boolean
+        Dim TwoFinals As Boolean
         Dim SemiStartCol As Integer
         Dim SessionWithTB As Integer
         If Not ((TB_Exists(1) And Comp.LowerFinals) Or TB_Exists(2)) Then Exit Sub
         ' Set when there are two finals, so each lane below is written to both the first and the
         ' last final.
-        If Comp.NumFinals = 2 Then OneFinal = True
+        If Comp.NumFinals = 2 Then TwoFinals = True
         Dim TBB_Processed As Boolean = TB_Processed(2, 1)
         If xPanel = 1 And Comp.LowerFinals Then
             SessionWithTB = Comp.NumSessions
@@ -176,7 +176,7 @@ Partial Public Class frm_OSS
                         ' first-panel tie-break; those lanes keep their current draw.
                         If Not (Comp.LowerFinals And xPanel = 1 And hs <= 2) Then
                             Comp.OssDraw(Comp.FirstFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
-                            If OneFinal = True Then Comp.OssDraw(Comp.LastFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
+                            If TwoFinals = True Then Comp.OssDraw(Comp.LastFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
                         End If
                         ' Restarts the count at the first matching lane so the group's members are
                         ' counted from here. Example: for a group of 3, this lane is 1 and the
@@ -191,7 +191,7 @@ Partial Public Class frm_OSS
                         SemiStartCol += 1
                         If Not (Comp.LowerFinals And xPanel = 1 And hs <= 2) Then
                             Comp.OssDraw(Comp.FirstFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
-                            If OneFinal = True Then Comp.OssDraw(Comp.LastFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
+                            If TwoFinals = True Then Comp.OssDraw(Comp.LastFinal, hs, Lanes) = SesPreResUnitID(SessionWithTB, LaneXXXCount)
                         End If
                         'Test for Last TB TPI to move'
                         If SemiStartCol = LastTB_NumTPIinGroups Then
