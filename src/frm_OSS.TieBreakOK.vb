@@ -9,10 +9,10 @@ Partial Class frm_OSS
         ' The button Name holds "panel.group", e.g. "2.3" for panel 2, group 3. CInt throws if the
         ' Name is in any other form.
         Dim PanelTBGroup As String = CType(Sender, System.Windows.Forms.Button).Name
-        Dim TPI() As String = PanelTBGroup.Split(".")
+        Dim PanelAndGroup() As String = PanelTBGroup.Split(".")
         Dim xPanel, xTBGroup As Integer
-        xPanel = CInt(TPI(0))
-        xTBGroup = CInt(TPI(1))
+        xPanel = CInt(PanelAndGroup(0))
+        xTBGroup = CInt(PanelAndGroup(1))
 
         ProcessTieBreakOK2(xPanel, xTBGroup)
     End Sub
