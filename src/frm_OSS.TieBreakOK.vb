@@ -148,7 +148,7 @@ Partial Class frm_OSS
     Private Sub ProcessTieBreakOK2(ByVal xPanel As Integer, ByVal TBG As Integer)
         Dim TPI As Integer
         Dim Result As String
-        Dim ShowWarning As Boolean
+        Dim CloseConfirmed As Boolean
 
         '*** Parameters to be set before each MSGBOX window *
         Dim title As String
@@ -171,7 +171,7 @@ Partial Class frm_OSS
             End If
         Next
 
-        ShowWarning = False
+        CloseConfirmed = False
         Title = "Closing a Tie Break Group"
         WarningText = "                 **** WARNING! ****" & vbCrLf & vbCrLf
         LimitedText = "You are about to close a Tie Break group" & vbCrLf & vbCrLf
@@ -181,17 +181,17 @@ Partial Class frm_OSS
 
         ' In test mode the group closes without asking for confirmation.
         If Comp.OSSTestMode Then
-            ShowWarning = True
+            CloseConfirmed = True
         Else
             Prompt = WarningText & LimitedText & CriticalText & InputText & PromptText
             Result = InputBox(Prompt, Title)
             ' The check ignores case. Cancel returns an empty string, which leaves the group open.
             If Result.ToLower = "close" Then
-                ShowWarning = True
+                CloseConfirmed = True
             End If
         End If
 
-        If ShowWarning = False Then
+        If CloseConfirmed = False Then
             Exit Sub
         End If
 
