@@ -477,7 +477,7 @@ Partial Public Class frm_OSS
         ' The box width is the larger of what the buttons need and FindGroupboxWidth. For example,
         ' 7 buttons need 10 + 7 * 100 = 710 px.
         W1 = 10 + BtnsPerRow * (BW + SpaceX)
-        W2 = CInt(FindGroupboxWidth(gbox_PrintPreRes))
+        W2 = FindGroupboxWidth(gbox_PrintPreRes)
         If W1 > W2 Then
             gbox_PrintPreRes.Width = W1
         Else
@@ -535,7 +535,7 @@ Partial Public Class frm_OSS
         gbox_PrintPSS.Location = New Point(X, Y)
 
         W1 = 10 + BtnsPerRow * (BW + SpaceX)
-        W2 = CInt(FindGroupboxWidth(gbox_PrintPSS))
+        W2 = FindGroupboxWidth(gbox_PrintPSS)
         If W1 > W2 Then
             gbox_PrintPSS.Width = W1
         Else
@@ -571,7 +571,7 @@ Partial Public Class frm_OSS
         gbox_PrintAllResults.Location = New Point(X, Y)
 
         W1 = 10 + BtnsPerRow * (BW + SpaceX)
-        W2 = CInt(FindGroupboxWidth(gbox_PrintAllResults))
+        W2 = FindGroupboxWidth(gbox_PrintAllResults)
         If W1 > W2 Then
             gbox_PrintAllResults.Width = W1
         Else
@@ -626,7 +626,7 @@ Partial Public Class frm_OSS
         gbox_PrintAddHeatInfo.Location = New Point(X, Y)
 
         W1 = 10 + BtnsPerRow * (BW + SpaceX)
-        W2 = CInt(FindGroupboxWidth(gbox_PrintAddHeatInfo))
+        W2 = FindGroupboxWidth(gbox_PrintAddHeatInfo)
         If W1 > W2 Then
             gbox_PrintAddHeatInfo.Width = W1
         Else
