@@ -43,7 +43,7 @@ Partial Public Class frm_OSS
         dataSender = CType(Sender, Windows.Forms.Button).Name
 
         Dim tmpWord() As String
-        tmpWord = dataSender.Split(CType(".", Char))
+        tmpWord = dataSender.Split("."c)
 
         LegalArea = CInt(tmpWord(0))
         iSession = CurrentlyDisplayedSession
