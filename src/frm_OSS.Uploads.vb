@@ -22,7 +22,7 @@ Partial Public Class frm_OSS
 
         ' OutStr starts as Nothing, and VB string concatenation treats that as an empty string, so
         ' the first += needs no initial value.
-        OutStr += CStr(M12.sp_thisGP_VersionReleaseFix) + ControlChars.CrLf
+        OutStr += M12.sp_thisGP_VersionReleaseFix + ControlChars.CrLf
         OutStr += Comp.Type + ControlChars.CrLf
 
         OutStr += CStr(TotNumSessions) + ControlChars.CrLf
@@ -423,7 +423,7 @@ Partial Public Class frm_OSS
             Next
         Loop
 
-        OutStr += CStr(M12.sp_thisGP_VersionReleaseFix) + ControlChars.CrLf
+        OutStr += M12.sp_thisGP_VersionReleaseFix + ControlChars.CrLf
         OutStr += "Part 1 **********" + ControlChars.CrLf
 
         ' Integers and Booleans joined with & are written as text, so the flags appear as "True"
