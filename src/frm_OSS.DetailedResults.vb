@@ -24,16 +24,16 @@ Partial Public Class frm_OSS
 
         Dim no_line_breaks As Boolean
         Dim r, h, max_cols, max_h As Integer
-        Dim col() As String
+        Dim OssNames() As String
         Dim c, l As Integer
         Dim temp As String
-        Dim OssTotal(,) As String
+        Dim OssRRE(,) As String
         Dim OssPP() As String
-        Dim OssNames() As String
+        Dim OssTotal() As String
         Dim OssCF() As String
         Dim OssGT() As String
         Dim OssPos() As String
-        Dim hasCF(,) As Integer
+        Dim NumSummaryCols(,) As Integer
         Dim nol As Integer
 
         'create matrix with max values
@@ -46,22 +46,22 @@ Partial Public Class frm_OSS
         Next
         ' Sized to the largest heat count of any stage so every stage fits. Slots above a stage's
         ' own heat count stay 0 and are never written out.
-        ReDim hasCF(max_cols, max_h)
+        ReDim NumSummaryCols(max_cols, max_h)
         For c = 1 To max_cols
             For h = 1 To Comp.OssNumHeats(c)
                 ' Column count after the race columns. Totals and Pos. are always present (2),
                 ' plus one each for penalty points, carried forward and grand totals. A heat with
                 ' penalty points and carried forward but no grand totals gives 4, and the range is
                 ' 2 to 5.
-                hasCF(c, h) = 2
+                NumSummaryCols(c, h) = 2
                 If Comp.OssUsePP(c, h) Then
-                    hasCF(c, h) = hasCF(c, h) + 1
+                    NumSummaryCols(c, h) = NumSummaryCols(c, h) + 1
                 End If
                 If Comp.hasCF(c) Then
-                    hasCF(c, h) = hasCF(c, h) + 1
+                    NumSummaryCols(c, h) = NumSummaryCols(c, h) + 1
                 End If
                 If Comp.hasGT(c) Then
-                    hasCF(c, h) = hasCF(c, h) + 1
+                    NumSummaryCols(c, h) = NumSummaryCols(c, h) + 1
                 End If
             Next
         Next
@@ -100,12 +100,12 @@ Partial Public Class frm_OSS
         Next
         For c = 1 To Comp.NumSessions + Comp.NumSemiFinals
             For h = 1 To Comp.OssNumHeats(c)
-                erg = erg & hasCF(c, h) & vbCrLf
+                erg = erg & NumSummaryCols(c, h) & vbCrLf
             Next
         Next
         For c = Comp.NumSessions + Comp.NumSemiFinals + 1 To Comp.NumSessions + Comp.NumSemiFinals + Comp.NumFinals
             For h = Comp.OssNumHeats(c) To 1 Step -1
-                erg = erg & hasCF(c, h) & vbCrLf
+                erg = erg & NumSummaryCols(c, h) & vbCrLf
             Next
         Next
         For c = 1 To Comp.NumSessions + Comp.NumSemiFinals
@@ -142,23 +142,21 @@ Partial Public Class frm_OSS
 
                 ' Arrays are 1-based with element 0 unused. They are rebuilt for each heat because
                 ' line and race counts differ between heats.
-                ReDim col(Comp.OssNumLines(c, h))
-                ReDim OssTotal(Comp.OsxNumRaces(c, h), Comp.OssNumLines(c, h))
-                ReDim OssPP(Comp.OssNumLines(c, h))
                 ReDim OssNames(Comp.OssNumLines(c, h))
+                ReDim OssRRE(Comp.OsxNumRaces(c, h), Comp.OssNumLines(c, h))
+                ReDim OssPP(Comp.OssNumLines(c, h))
+                ReDim OssTotal(Comp.OssNumLines(c, h))
                 ReDim OssCF(Comp.OssNumLines(c, h))
                 ReDim OssGT(Comp.OssNumLines(c, h))
                 ReDim OssPos(Comp.OssNumLines(c, h))
 
                 For l = 1 To Comp.OssNumLines(c, h)
-                    col(l) = Comp.OssUnitName(c, h, l)
+                    OssNames(l) = Comp.OssUnitName(c, h, l)
                     For r = 1 To Comp.OsxNumRaces(c, h)
-                        OssTotal(r, l) = Comp.OssRRE(c, h, r, l)
+                        OssRRE(r, l) = Comp.OssRRE(c, h, r, l)
                     Next
                     OssPP(l) = Comp.OssPP(c, h, l)
-                    ' OssNames carries Comp.OssTotal for each line and is written under the Totals
-                    ' header.
-                    OssNames(l) = Comp.OssTotal(c, h, l)
+                    OssTotal(l) = Comp.OssTotal(c, h, l)
                     OssCF(l) = Comp.OssCF(c, h, l)
                     OssGT(l) = Comp.OssGT(c, h, l)
                     OssPos(l) = Comp.OssPos(c, h, l)
@@ -180,20 +178,20 @@ Partial Public Class frm_OSS
                                 ' races, penalty points, totals, carried forward, grand total and
                                 ' position stay together. Any new per-line array must be swapped
                                 ' here as well.
-                                temp = col(l)
-                                col(l) = col(l + 1)
-                                col(l + 1) = temp
+                                temp = OssNames(l)
+                                OssNames(l) = OssNames(l + 1)
+                                OssNames(l + 1) = temp
                                 For r = 1 To Comp.OsxNumRaces(c, h)
-                                    temp = OssTotal(r, l)
-                                    OssTotal(r, l) = OssTotal(r, l + 1)
-                                    OssTotal(r, l + 1) = temp
+                                    temp = OssRRE(r, l)
+                                    OssRRE(r, l) = OssRRE(r, l + 1)
+                                    OssRRE(r, l + 1) = temp
                                 Next
                                 temp = OssPP(l)
                                 OssPP(l) = OssPP(l + 1)
                                 OssPP(l + 1) = temp
-                                temp = OssNames(l)
-                                OssNames(l) = OssNames(l + 1)
-                                OssNames(l + 1) = temp
+                                temp = OssTotal(l)
+                                OssTotal(l) = OssTotal(l + 1)
+                                OssTotal(l + 1) = temp
                                 temp = OssCF(l)
                                 OssCF(l) = OssCF(l + 1)
                                 OssCF(l + 1) = temp
@@ -211,11 +209,11 @@ Partial Public Class frm_OSS
                 ' of race 1, race 2 and so on, then the remaining columns in the same order as the
                 ' headers above.
                 For l = 1 To Comp.OssNumLines(c, h)
-                    erg = erg & col(l) & vbCrLf
+                    erg = erg & OssNames(l) & vbCrLf
                 Next
                 For r = 1 To Comp.OsxNumRaces(c, h)
                     For l = 1 To Comp.OssNumLines(c, h)
-                        erg = erg & OssTotal(r, l) & vbCrLf
+                        erg = erg & OssRRE(r, l) & vbCrLf
                     Next
                 Next
                 If Comp.OssUsePP(c, h) Then
@@ -224,7 +222,7 @@ Partial Public Class frm_OSS
                     Next
                 End If
                 For l = 1 To Comp.OssNumLines(c, h)
-                    erg = erg & OssNames(l) & vbCrLf
+                    erg = erg & OssTotal(l) & vbCrLf
                 Next
                 If Comp.hasCF(c) Then
                     For l = 1 To Comp.OssNumLines(c, h)
@@ -258,21 +256,21 @@ Partial Public Class frm_OSS
                 If Comp.hasGT(c) Then erg = erg & "Grand Totals" & vbCrLf
                 erg = erg & "Pos." & vbCrLf
 
-                ReDim col(Comp.OssNumLines(c, h))
-                ReDim OssTotal(Comp.OsxNumRaces(c, h), Comp.OssNumLines(c, h))
-                ReDim OssPP(Comp.OssNumLines(c, h))
                 ReDim OssNames(Comp.OssNumLines(c, h))
+                ReDim OssRRE(Comp.OsxNumRaces(c, h), Comp.OssNumLines(c, h))
+                ReDim OssPP(Comp.OssNumLines(c, h))
+                ReDim OssTotal(Comp.OssNumLines(c, h))
                 ReDim OssCF(Comp.OssNumLines(c, h))
                 ReDim OssGT(Comp.OssNumLines(c, h))
                 ReDim OssPos(Comp.OssNumLines(c, h))
 
                 For l = 1 To Comp.OssNumLines(c, h)
-                    col(l) = Comp.OssUnitName(c, h, l)
+                    OssNames(l) = Comp.OssUnitName(c, h, l)
                     For r = 1 To Comp.OsxNumRaces(c, h)
-                        OssTotal(r, l) = Comp.OssRRE(c, h, r, l)
+                        OssRRE(r, l) = Comp.OssRRE(c, h, r, l)
                     Next
                     OssPP(l) = Comp.OssPP(c, h, l)
-                    OssNames(l) = Comp.OssTotal(c, h, l)
+                    OssTotal(l) = Comp.OssTotal(c, h, l)
                     OssCF(l) = Comp.OssCF(c, h, l)
                     OssGT(l) = Comp.OssGT(c, h, l)
                     OssPos(l) = Comp.OssPos(c, h, l)
@@ -288,20 +286,20 @@ Partial Public Class frm_OSS
                         For l = 1 To Comp.OssNumLines(c, h) - 1
                             If GPC_StrToInt(OssPos(l)) > GPC_StrToInt(OssPos(l + 1)) Then
                                 no_line_breaks = False
-                                temp = col(l)
-                                col(l) = col(l + 1)
-                                col(l + 1) = temp
+                                temp = OssNames(l)
+                                OssNames(l) = OssNames(l + 1)
+                                OssNames(l + 1) = temp
                                 For r = 1 To Comp.OsxNumRaces(c, h)
-                                    temp = OssTotal(r, l)
-                                    OssTotal(r, l) = OssTotal(r, l + 1)
-                                    OssTotal(r, l + 1) = temp
+                                    temp = OssRRE(r, l)
+                                    OssRRE(r, l) = OssRRE(r, l + 1)
+                                    OssRRE(r, l + 1) = temp
                                 Next
                                 temp = OssPP(l)
                                 OssPP(l) = OssPP(l + 1)
                                 OssPP(l + 1) = temp
-                                temp = OssNames(l)
-                                OssNames(l) = OssNames(l + 1)
-                                OssNames(l + 1) = temp
+                                temp = OssTotal(l)
+                                OssTotal(l) = OssTotal(l + 1)
+                                OssTotal(l + 1) = temp
                                 temp = OssCF(l)
                                 OssCF(l) = OssCF(l + 1)
                                 OssCF(l + 1) = temp
@@ -316,11 +314,11 @@ Partial Public Class frm_OSS
                     Loop
                 End If
                 For l = 1 To Comp.OssNumLines(c, h)
-                    erg = erg & col(l) & vbCrLf
+                    erg = erg & OssNames(l) & vbCrLf
                 Next
                 For r = 1 To Comp.OsxNumRaces(c, h)
                     For l = 1 To Comp.OssNumLines(c, h)
-                        erg = erg & OssTotal(r, l) & vbCrLf
+                        erg = erg & OssRRE(r, l) & vbCrLf
                     Next
                 Next
                 If Comp.OssUsePP(c, h) Then
@@ -329,7 +327,7 @@ Partial Public Class frm_OSS
                     Next
                 End If
                 For l = 1 To Comp.OssNumLines(c, h)
-                    erg = erg & OssNames(l) & vbCrLf
+                    erg = erg & OssTotal(l) & vbCrLf
                 Next
                 If Comp.hasCF(c) Then
                     For l = 1 To Comp.OssNumLines(c, h)
