@@ -195,7 +195,7 @@ Partial Public Class frm_OSS
         Dim TransCFArray(Comp.OssNumLines(S, H)) As String
         Dim TransGTArray(Comp.OssNumLines(S, H)) As String
         Dim TransPosArray(Comp.OssNumLines(S, H)) As String
-        Dim NumRaces As Integer
+        Dim NumSummaryCols As Integer
 
         'Transfer Comp-object array values order by Pos to local variables
         For i = 1 To Comp.OssNumLines(S, H)
@@ -280,17 +280,17 @@ Partial Public Class frm_OSS
 
         ' This counts the columns after the races: Totals and Pos always, plus PP, CF and GT when
         ' each is used.
-        NumRaces = 2
-        If Comp.OssUsePP(S, H) Then NumRaces += 1
-        If Comp.hasCF(S) Then NumRaces += 1
-        If Comp.hasGT(S) Then NumRaces += 1
+        NumSummaryCols = 2
+        If Comp.OssUsePP(S, H) Then NumSummaryCols += 1
+        If Comp.hasCF(S) Then NumSummaryCols += 1
+        If Comp.hasGT(S) Then NumSummaryCols += 1
 
         OutStr += "452" & ControlChars.CrLf
         OutStr += CStr(Comp.OssNumLines(S, H)) & ControlChars.CrLf
         OutStr += Tmp & ControlChars.CrLf
         ' This equals the number of heading lines that follow: the blank one, the race names and
         ' the extra columns. For example, 6 races with PP and CF but no GT give 1 + 6 + 4 = 11.
-        OutStr += CStr(1 + Comp.OsxNumRaces(S, H) + NumRaces) & ControlChars.CrLf
+        OutStr += CStr(1 + Comp.OsxNumRaces(S, H) + NumSummaryCols) & ControlChars.CrLf
         OutStr += "" & ControlChars.CrLf 'Place in Enabled slot instead of an X
 
         For Race = 1 To Comp.OsxNumRaces(S, H)
