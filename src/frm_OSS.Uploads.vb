@@ -183,7 +183,7 @@ Partial Public Class frm_OSS
     Private Function CreateWebLastHeat(ByVal S As Integer, ByVal H As Integer) As String
         Dim OutStr As String
         Dim i As Integer
-        Dim OutOfOrder As Boolean
+        Dim InOrder As Boolean
         Dim N As Integer
         Dim Tmp As String
         Dim Tmp2 As String
@@ -211,15 +211,15 @@ Partial Public Class frm_OSS
         Next
 
         'Sort transferred values above (if necessary)
-        OutOfOrder = False
-        ' Bubble sort on Pos, with the flag meaning the reverse of its name: True means the pass
+        InOrder = False
+        ' Bubble sort on Pos, where InOrder True means the pass
         ' made no swap. The loop ends after a clean pass. Every Pos must convert with CInt, or the
         ' sort throws. Equal positions are never swapped, so tied lines keep their original order.
-        Do While OutOfOrder = False
-            OutOfOrder = True
+        Do While InOrder = False
+            InOrder = True
             For i = 1 To Comp.OssNumLines(S, H) - 1
                 If CInt(TransPosArray(i)) > CInt(TransPosArray(i + 1)) Then
-                    OutOfOrder = False
+                    InOrder = False
                     ' Every parallel array is swapped together so that each row stays with its
                     ' unit name.
                     Tmp = TransLineArray(i)
@@ -351,7 +351,7 @@ Partial Public Class frm_OSS
         Dim OutStr As String
 
         Dim i As Integer
-        Dim OutOfOrder As Boolean
+        Dim InOrder As Boolean
         Dim N As Integer
         Dim Tmp As String
         Dim Tmp2 As String
@@ -377,12 +377,12 @@ Partial Public Class frm_OSS
         Next
 
         'Sort transferred values above (if necessary)
-        OutOfOrder = False
-        Do While OutOfOrder = False
-            OutOfOrder = True
+        InOrder = False
+        Do While InOrder = False
+            InOrder = True
             For i = 1 To Comp.OssNumLines(cS, cH) - 1
                 If CInt(TransPosArray(i)) > CInt(TransPosArray(i + 1)) Then
-                    OutOfOrder = False
+                    InOrder = False
                     Tmp = TransLineArray(i)
                     Tmp2 = TransLineArray(i + 1)
                     TransLineArray(i) = Tmp2
