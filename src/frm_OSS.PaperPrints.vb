@@ -222,8 +222,8 @@ Partial Public Class frm_OSS
         Dim printPage As Integer
         Dim maxWidth As Integer, maxHeight As Integer
         Dim pdfDocument As PdfDocument
-        Dim colSepX As Integer
-        Dim lineHeight2 As Integer
+        Dim xPonyDetails As Integer
+        Dim xPonyName As Integer
         Dim riderCnt As Integer
         Dim firstRiderNo As Integer
         Dim L As Integer
@@ -237,17 +237,15 @@ Partial Public Class frm_OSS
         xTotal = 360
         xFarRight = 480
 
-        Dim xLength As Integer
-        Dim PrintRowSize As Integer
-        Dim pageHeight As Integer
-        ' Despite their names, lineHeight1, pageHeight, lineHeight2, xLength, PrintRowSize and
-        ' colSepX are only used as x positions for the columns below.
-        Dim lineHeight1 As Integer = spPaperMargin
-        pageHeight = 60
-        lineHeight2 = 350
-        xLength = 500
-        PrintRowSize = pageHeight + 10
-        colSepX = 200 'x start position for the pony details
+        Dim xPoints As Integer
+        Dim xClub As Integer
+        Dim xRiderDetails As Integer
+        Dim xRiderNo As Integer = spPaperMargin
+        xRiderDetails = 60
+        xPonyName = 350
+        xPoints = 500
+        xClub = xRiderDetails + 10
+        xPonyDetails = 200 'x start position for the pony details
 
         pdfDocument = New PdfDocument
 
@@ -319,22 +317,22 @@ Partial Public Class frm_OSS
 
                 End If
                 '--rider details------------
-                pdfGfx(printPage).DrawString(ValPrtTxt(CStr(firstRiderNo) & ")"), xlprintFontB, XBrushes.Black, lineHeight1, A4maxHeight, XStringFormats.TopCenter)
+                pdfGfx(printPage).DrawString(ValPrtTxt(CStr(firstRiderNo) & ")"), xlprintFontB, XBrushes.Black, xRiderNo, A4maxHeight, XStringFormats.TopCenter)
 
                 riderDetails = Comp.RiderName(thisUnit, J)
                 If Not String.IsNullOrEmpty(Comp.RiderStartNumber(thisUnit, J)) Then riderDetails &= " (" & Comp.RiderStartNumber(thisUnit, J) & ")"
                 If Not String.IsNullOrEmpty(Comp.RiderLicence(thisUnit, J)) Then riderDetails &= " / " & Comp.RiderLicence(thisUnit, J)
-                pdfGfx(printPage).DrawString(ValPrtTxt(riderDetails), xlprintFontB, XBrushes.Black, pageHeight, A4maxHeight, XStringFormats.TopLeft) 'Rider
-                pdfGfx(printPage).DrawString(ValPrtTxt(Comp.PonyName(thisUnit, J)), xlprintFontB, XBrushes.Black, lineHeight2, A4maxHeight, XStringFormats.TopLeft) 'Pony
+                pdfGfx(printPage).DrawString(ValPrtTxt(riderDetails), xlprintFontB, XBrushes.Black, xRiderDetails, A4maxHeight, XStringFormats.TopLeft) 'Rider
+                pdfGfx(printPage).DrawString(ValPrtTxt(Comp.PonyName(thisUnit, J)), xlprintFontB, XBrushes.Black, xPonyName, A4maxHeight, XStringFormats.TopLeft) 'Pony
                 ' Placing and points belong to the unit, so every rider of the unit shows the same
                 ' values.
-                pdfGfx(printPage).DrawString(ValPrtTxt(sFLetter & ", " & CStr(SesPreResPoints(Comp.TotNumSessions, thisRow)) & " points"), xlprintFontB, XBrushes.Black, xLength, A4maxHeight, XStringFormats.TopLeft)
+                pdfGfx(printPage).DrawString(ValPrtTxt(sFLetter & ", " & CStr(SesPreResPoints(Comp.TotNumSessions, thisRow)) & " points"), xlprintFontB, XBrushes.Black, xPoints, A4maxHeight, XStringFormats.TopLeft)
                 A4maxHeight = A4maxHeight + headingSize
 
-                pdfGfx(printPage).DrawString(ValPrtTxt(Comp.RiderClub(thisUnit, J)), xlprintFontD, XBrushes.Black, PrintRowSize, A4maxHeight, XStringFormats.TopLeft) 'Club
+                pdfGfx(printPage).DrawString(ValPrtTxt(Comp.RiderClub(thisUnit, J)), xlprintFontD, XBrushes.Black, xClub, A4maxHeight, XStringFormats.TopLeft) 'Club
 
                 ponyDetails = Comp.PonySex(thisUnit, J) & " / " & Comp.PonyLicence(thisUnit, J) & " / " & Comp.PonyAge(thisUnit, J) & " / " & Comp.PonyOwner(thisUnit, J)
-                pdfGfx(printPage).DrawString(ValPrtTxt(ponyDetails), xlprintFontD, XBrushes.Black, colSepX, A4maxHeight, XStringFormats.TopLeft)
+                pdfGfx(printPage).DrawString(ValPrtTxt(ponyDetails), xlprintFontD, XBrushes.Black, xPonyDetails, A4maxHeight, XStringFormats.TopLeft)
 
                 A4maxHeight = A4maxHeight + subheadingSize + tmpLineHeight
 
