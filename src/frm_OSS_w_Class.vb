@@ -21,7 +21,7 @@ Partial Public Class frm_OSS
 
         Dim txtTmp As String
         Dim a As Integer
-        Dim LegalArea As Integer
+        Dim RaceNum As Integer
         Dim AllLinesFilled As Boolean
         Dim TmpArray() As Double
         Dim WhatsWrong As Boolean
@@ -45,7 +45,7 @@ Partial Public Class frm_OSS
         Dim tmpWord() As String
         tmpWord = dataSender.Split("."c)
 
-        LegalArea = CInt(tmpWord(0))
+        RaceNum = CInt(tmpWord(0))
         iSession = CurrentlyDisplayedSession
         iHeat = CurrentlyDisplayedHeat
 
@@ -73,7 +73,7 @@ Partial Public Class frm_OSS
                 For iR = 1 To M3b.Comp.OssNumLines(iSession, iHeat)
                     ' This emptiness check reads the text boxes. The legality check below reads
                     ' the stored OssRRE values.
-                    If tbox_RRE(LegalArea, iR).Text = "" Then
+                    If tbox_RRE(RaceNum, iR).Text = "" Then
                         AllLinesFilled = False
                     End If
                 Next
@@ -85,8 +85,8 @@ Partial Public Class frm_OSS
                     ' Focus goes to the first empty box. The routine exits whether or not one is
                     ' found.
                     For iR = 1 To M3b.Comp.OssNumLines(iSession, iHeat)
-                        If tbox_RRE(LegalArea, iR).Text = "" Then
-                            tbox_RRE(LegalArea, iR).Focus()
+                        If tbox_RRE(RaceNum, iR).Text = "" Then
+                            tbox_RRE(RaceNum, iR).Focus()
                             Exit Sub
                         End If
                     Next
@@ -103,7 +103,7 @@ Partial Public Class frm_OSS
                         ' exceed any legal point value.
                         TmpArray(0) = 9999
                         For iR = 1 To M3b.Comp.OssNumLines(iSession, iHeat)
-                            TmpArray(iR) = M3b.Comp.OssRRE(iSession, iHeat, LegalArea, iR)
+                            TmpArray(iR) = M3b.Comp.OssRRE(iSession, iHeat, RaceNum, iR)
                         Next
                         Array.Sort(TmpArray)
                         Array.Reverse(TmpArray)
@@ -159,10 +159,10 @@ Partial Public Class frm_OSS
                 ReDim PositionNum(M3b.Comp.OssNumLines(iSession, iHeat))
                 PositionNum(0) = 0
                 For iR = 1 To M3b.Comp.OssNumLines(iSession, iHeat)
-                    If M3b.Comp.OssRRE(iSession, iHeat, LegalArea, iR) = "" Then
+                    If M3b.Comp.OssRRE(iSession, iHeat, RaceNum, iR) = "" Then
                         PositionNum(iR) = EMPTY_AREA
                     Else
-                        PositionNum(iR) = CInt(M3b.Comp.OssRRE(iSession, iHeat, LegalArea, iR))
+                        PositionNum(iR) = CInt(M3b.Comp.OssRRE(iSession, iHeat, RaceNum, iR))
                     End If
                 Next iR
                 Array.Sort(PositionNum)
@@ -188,7 +188,7 @@ Partial Public Class frm_OSS
                                         MessageBoxButtons.OK, _
                                         MessageBoxIcon.Error, _
                                         MessageBoxDefaultButton.Button1)
-                    tbox_RRE(LegalArea, 1).Focus()
+                    tbox_RRE(RaceNum, 1).Focus()
                     Exit Sub
                 Else
 
@@ -231,7 +231,7 @@ Partial Public Class frm_OSS
                                             MessageBoxButtons.OK, _
                                             MessageBoxIcon.Error, _
                                             MessageBoxDefaultButton.Button1)
-                        tbox_RRE(LegalArea, 1).Focus()
+                        tbox_RRE(RaceNum, 1).Focus()
                         Exit Sub
                     Else
 
@@ -256,7 +256,7 @@ Partial Public Class frm_OSS
                                                 MessageBoxButtons.OK, _
                                                 MessageBoxIcon.Error, _
                                                 MessageBoxDefaultButton.Button1)
-                            tbox_RRE(LegalArea, 1).Focus()
+                            tbox_RRE(RaceNum, 1).Focus()
                             Exit Sub
                         End If
 
@@ -280,7 +280,7 @@ Partial Public Class frm_OSS
                                 MessageBoxIcon.Exclamation, _
                                 MessageBoxDefaultButton.Button2)
                             If MyReply = Windows.Forms.DialogResult.Cancel Then
-                                tbox_RRE(LegalArea, 1).Focus()
+                                tbox_RRE(RaceNum, 1).Focus()
                                 Exit Sub
                             End If
                         End If
@@ -318,22 +318,22 @@ Partial Public Class frm_OSS
         ' leaves the entered positions unconverted.
         If M3b.Comp.PosMode Then
             For a = 1 To M3b.Comp.OssNumLines(iSession, iHeat)
-                If tbox_RRE(LegalArea, a).Text <> "" Then
+                If tbox_RRE(RaceNum, a).Text <> "" Then
                     ' Position p becomes NumOfLines - p + 1 points, written to both the stored
                     ' value and the text box. Example: with NumOfLines 4, position 1 gives 4
                     ' points and position 3 gives 2.
-                    M3b.Comp.OssRRE(iSession, iHeat, LegalArea, a) = CStr((NumOfLines - CInt(tbox_RRE(LegalArea, a).Text)) + 1)
-                    tbox_RRE(LegalArea, a).Text = M3b.Comp.OssRRE(iSession, iHeat, LegalArea, a)
+                    M3b.Comp.OssRRE(iSession, iHeat, RaceNum, a) = CStr((NumOfLines - CInt(tbox_RRE(RaceNum, a).Text)) + 1)
+                    tbox_RRE(RaceNum, a).Text = M3b.Comp.OssRRE(iSession, iHeat, RaceNum, a)
                 Else
                     ' A blank position is a disqualification and is stored as "0".
-                    tbox_RRE(LegalArea, a).Text = "0"
-                    M3b.Comp.OssRRE(iSession, iHeat, LegalArea, a) = "0"
+                    tbox_RRE(RaceNum, a).Text = "0"
+                    M3b.Comp.OssRRE(iSession, iHeat, RaceNum, a) = "0"
                 End If
             Next a
         End If
 
         '********************** we are now ready to close the race and put these number on the points sheet.
-        CloseRaceOrPP("Race", LegalArea)
+        CloseRaceOrPP("Race", RaceNum)
 
         WriteCompFile(sp_CompFileName)
 
