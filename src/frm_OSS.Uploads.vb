@@ -114,7 +114,7 @@ Partial Public Class frm_OSS
         Dim MyCompInfo As Byte() = String2ByteArray(CreateWebCompInfo(1))
         Dim pdfFile As String
         Dim ReportType As String
-        Dim Pdf2Add As Boolean
+        Dim UploadFailed As Boolean
         Dim StatusLog As String
 
         Dim NewFilebuffer As Byte() = String2ByteArray((CreateWebLiveStream1))
@@ -122,18 +122,18 @@ Partial Public Class frm_OSS
         pdfFile = "NoPdfFile"
 
         ReportType = "LiveStream1"
-        Pdf2Add = False
+        UploadFailed = False
         StatusLog = ""
         ' Once the competition is validated, only the heat data goes up and the competition info
         ' is no longer sent.
         If CountryCompHasBeenValidated Then
-            UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, Pdf2Add, StatusLog)
+            UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, UploadFailed, StatusLog)
         Else
-            Pdf2Add = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
+            UploadFailed = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
         End If
 
-        ' Pdf2Add still False counts as success, on either path.
-        If Pdf2Add = False Then
+        ' UploadFailed still False counts as success, on either path.
+        If UploadFailed = False Then
             CountryCompHasBeenValidated = True
 
             ' e.Result is only filled in under tpAutoTest. Otherwise the worker leaves it as
@@ -496,33 +496,33 @@ Partial Public Class frm_OSS
         Dim NewFilebuffer As Byte() = String2ByteArray((CreateWebLastHeat(CastArgData._S, CastArgData._H)))
         Dim pdfFile As String = "NoPdfFile"
         Dim ReportType As String = "LastHeat"
-        Dim Pdf2Add As Boolean = False
+        Dim UploadFailed As Boolean = False
         Dim StatusLog As String = ""
 
         If CountryCompHasBeenValidated Then
-            UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, Pdf2Add, StatusLog)
+            UploadLastHeat(M12.GP_Country, Comp.ID, NewFilebuffer, ReportType, UploadFailed, StatusLog)
         Else
-            Pdf2Add = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
+            UploadFailed = Not FtpUpload(False, 1, M12.GP_Country, Comp.ID, MyCompInfo, NewFilebuffer, pdfFile, ReportType)
         End If
 
         ' The first report succeeding is what switches later uploads to the validated path.
-        If Pdf2Add = False Then
+        If UploadFailed = False Then
             CountryCompHasBeenValidated = True
         Else
             e.Result = "It is currently not possible to connect to the web. Results for the last race was NOT uploded!"
         End If
 
-        ' Pdf2Add and StatusLog are reset so the second upload's outcome is not confused with the
+        ' UploadFailed and StatusLog are reset so the second upload's outcome is not confused with the
         ' first one's. LiveStream2 always goes through UploadLastHeat, and its outcome does not
         ' affect e.Result.
         NewFilebuffer = String2ByteArray((CreateWebLiveStream2(CastArgData._S, CastArgData._H)))
         pdfFile = "NoPdfFile"
         ReportType = "LiveStream2"
-        Pdf2Add = False
+        UploadFailed = False
         StatusLog = ""
-        UploadLastHeat(GP_Country, Comp.ID, NewFilebuffer, ReportType, Pdf2Add, StatusLog)
+        UploadLastHeat(GP_Country, Comp.ID, NewFilebuffer, ReportType, UploadFailed, StatusLog)
 
-        If Pdf2Add = False Then
+        If UploadFailed = False Then
             'NOP
         End If
     End Sub
@@ -567,11 +567,11 @@ Partial Public Class frm_OSS
 
         Dim StatusBuffer As Byte() = String2ByteArray(CreateNewStatus(CastArgData.HeatInProgress))
         Dim ReportType As String = "WideScreen"
-        Dim Pdf2Add As Boolean = False
+        Dim UploadFailed As Boolean = False
         Dim StatusLog As String = ""
-        UpdateWideScreen(GP_Country, Comp.ID, StatusBuffer, ReportType, Pdf2Add, StatusLog)
+        UpdateWideScreen(GP_Country, Comp.ID, StatusBuffer, ReportType, UploadFailed, StatusLog)
 
-        If Pdf2Add = False Then
+        If UploadFailed = False Then
             e.Result = "WideScreen successfully updated with new status...."
         Else
             e.Result = "It is currently not possible to connect to the web. WideScreen was not updated with the latest status!"
