@@ -98,7 +98,6 @@ Partial Module M3b
 
             Dim sFCS As String = Nothing
             Dim temp As String
-            Dim myString As String
 
             temp = "ERROR!"
 
@@ -106,8 +105,7 @@ Partial Module M3b
                 ' The standalone form puts txtComT200 and the session number before the heat
                 ' label.
                 If standaloneSession Then
-                    myString = txtComT200 & " " & s & ", " & txtComT112 & " " & h
-                    Return myString
+                    Return txtComT200 & " " & s & ", " & txtComT112 & " " & h
                 Else
                     Return txtComT112 & " " & h
                 End If
