@@ -798,7 +798,7 @@ Partial Public Module M3b
 
 
         ''' <summary>
-        ''' Unit IDs are used directly as keys, without Comp.Key. The auto-test message at 724 shows
+        ''' Unit IDs are used directly as keys, without Comp.Key. The auto-test message below shows
         ''' that IDs are expected to start with "u".
         ''' </summary>
         Shared Property UnitName(u As String) As String
