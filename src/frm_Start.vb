@@ -353,7 +353,7 @@ Partial Public Class frm_Start
         ' Resetting the flag here means the version comparison block below never runs.
         bo_LoadNewestReleaseFile = False
 
-        Dim prefix As Integer
+        Dim v As Integer
         Dim r As Integer
         Dim f As Integer
 
@@ -363,19 +363,19 @@ Partial Public Class frm_Start
             '#####################################################################################
             '#####################################################################################
 
-            prefix = Mid(st_NewestRelease, 1, 1)
+            v = Mid(st_NewestRelease, 1, 1)
             r = Mid(st_NewestRelease, 2, 1)
             f = Mid(st_NewestRelease, 3, 1)
 
             ' The release number is compared only when the version is equal, and the fix only when
             ' both are equal, so at most one dialog is shown.
-            If prefix > sp_thisGP_Version Then
+            If v > sp_thisGP_Version Then
                 Dim newUpdateForm As New frm_Dlg01("Version", st_NewestRelease)
                 newUpdateForm.ShowDialog()
-            ElseIf prefix = sp_thisGP_Version And r > sp_thisGP_Release Then
+            ElseIf v = sp_thisGP_Version And r > sp_thisGP_Release Then
                 Dim newUpdateForm As New frm_Dlg01("Release", st_NewestRelease)
                 newUpdateForm.ShowDialog()
-            ElseIf prefix = sp_thisGP_Version And r = sp_thisGP_Release And f > sp_thisGP_Fix Then
+            ElseIf v = sp_thisGP_Version And r = sp_thisGP_Release And f > sp_thisGP_Fix Then
                 Dim newUpdateForm As New frm_Dlg01("Fix", st_NewestRelease)
                 newUpdateForm.ShowDialog()
             End If
