@@ -35,7 +35,7 @@ Partial Public Class frm_OSS
         Dim NumBtns As Integer
         Dim NumTBs As Integer
         Dim NumHeats As Integer
-        Dim ButtHeight As Integer
+        Dim HeatButtGap As Integer
         Dim LF As Integer
 
         Dim BttnTop As Integer
@@ -186,15 +186,14 @@ Partial Public Class frm_OSS
             ' Heat width so that NumHeats buttons with gaps of a tenth of a heat width fill one
             ' session button. For 172 px and 3 heats: 172 / 3.2 = 53.75, which rounds to 54.
             jj = CInt(BttnHBtnPixWidth / (NumHeats + NumHeats * fButtHtWd_X - fButtHtWd_X))
-            ' ButtHeight holds the gap between heat buttons, not a height. In the example 54 / 10
-            ' rounds to 5.
-            ButtHeight = CInt(jj * fButtHtWd_X)
+            ' The gap between heat buttons. In the example 54 / 10 rounds to 5.
+            HeatButtGap = CInt(jj * fButtHtWd_X)
             If Comp.isSession(i) Then
                 For j = 1 To NumHeats
                     ButtLeft = btn_Session(i).Location.X
                     ' Heat j starts (j - 1) steps of width plus gap to the right of its session
                     ' button's left edge.
-                    HeatLeft = ButtLeft + ((jj + ButtHeight) * j) - (jj + ButtHeight)
+                    HeatLeft = ButtLeft + ((jj + HeatButtGap) * j) - (jj + HeatButtGap)
                     If Not tpAutoTest Then
                         btn_Heat(i, j).Text = Comp.HeatDesc(i, j, Comp.OssNumHeats(i), True, False, False, False)
                     Else
@@ -207,7 +206,7 @@ Partial Public Class frm_OSS
             ElseIf Comp.isSemiFinal(i) Then
                 For j = 1 To NumHeats
                     ButtLeft = btn_Session(i).Location.X
-                    HeatLeft = ButtLeft + ((jj + ButtHeight) * j) - (jj + ButtHeight)
+                    HeatLeft = ButtLeft + ((jj + HeatButtGap) * j) - (jj + HeatButtGap)
                     If Not tpAutoTest Then
                         btn_Heat(i, j).Text = Comp.HeatDesc(i, j, Comp.OssNumHeats(i), True, False, False, False)
                     Else
@@ -229,7 +228,7 @@ Partial Public Class frm_OSS
                 For j = NumHeats To 1 Step -1
                     ii = ii + 1
                     ButtLeft = btn_Session(i).Location.X
-                    HeatLeft = ButtLeft + ((jj + ButtHeight) * ii) - (jj + ButtHeight)
+                    HeatLeft = ButtLeft + ((jj + HeatButtGap) * ii) - (jj + HeatButtGap)
 
                     If Not tpAutoTest Then
                         btn_Heat(i, j).Text = Comp.HeatDesc(i, j, Comp.OssNumHeats(i), True, False, False, False)
